@@ -1,0 +1,118 @@
+using System;
+using System.Runtime.InteropServices;
+using System.Runtime.InteropServices.ComTypes;
+using System.Collections;
+using System.Threading;
+
+namespace ACDB
+{
+	
+	internal sealed partial class __RuntimeSession_EventProvider : __RuntimeSession_Event, IDisposable
+	{
+		private IConnectionPointContainer m_ConnectionPointContainer;
+
+		private ArrayList m_aEventSinkHelpers;
+
+		private IConnectionPoint m_ConnectionPoint;
+
+		/// <summary>
+		/// Runs lazily on the first subscription and again after the last handler is removed, since
+		/// removal clears the connection point and list.
+		/// </summary>
+		private void Init()
+		{
+			IConnectionPoint pCP = null;
+			// Interface ID of the event interface whose connection point receives the sinks.
+			Guid riid = new Guid(new byte[] { 11, 177, 99, 210, 34, 209, 27, 64, 168, 107, 74, 73, 150, 216, 228, 23 });
+			m_ConnectionPointContainer.FindConnectionPoint(ref riid, out pCP);
+			m_ConnectionPoint = (IConnectionPoint)pCP;
+			m_aEventSinkHelpers = new ArrayList();
+		}
+
+		/// <summary>
+		/// Each call advises a new sink, so adding the same handler twice yields two sinks and two
+		/// callbacks per event.
+		/// </summary>
+		public void add_BatchAvailable(__RuntimeSession_BatchAvailableEventHandler handler)
+		{
+			// Locks on this instance, so add and remove are serialized against each other.
+			Monitor.Enter(this);
+			try
+			{
+				if (m_ConnectionPoint == null)
+				{
+					Init();
+				}
+				__RuntimeSession_SinkHelper __RuntimeSession_SinkHelper = new __RuntimeSession_SinkHelper();
+				int cookie = 0;
+				m_ConnectionPoint.Advise(__RuntimeSession_SinkHelper, out cookie);
+				// The cookie is kept so that remove can unadvise exactly this sink.
+				__RuntimeSession_SinkHelper.m_dwCookie = cookie;
+				__RuntimeSession_SinkHelper.m_BatchAvailableDelegate = handler;
+				m_aEventSinkHelpers.Add(__RuntimeSession_SinkHelper);
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		/// <summary>
+		/// Removes only the first sink whose delegate equals the handler; an unknown handler or an
+		/// empty list does nothing.
+		/// </summary>
+		public void remove_BatchAvailable(__RuntimeSession_BatchAvailableEventHandler handler)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_aEventSinkHelpers != null)
+				{
+					int count = m_aEventSinkHelpers.Count;
+					int num = 0;
+					if (0 < count)
+					{
+						do
+						{
+							__RuntimeSession_SinkHelper __RuntimeSession_SinkHelper = (__RuntimeSession_SinkHelper)m_aEventSinkHelpers[num];
+							if (__RuntimeSession_SinkHelper.m_BatchAvailableDelegate != null && __RuntimeSession_SinkHelper.m_BatchAvailableDelegate.Equals(handler))
+							{
+								m_aEventSinkHelpers.RemoveAt(num);
+								m_ConnectionPoint.Unadvise(__RuntimeSession_SinkHelper.m_dwCookie);
+								// Count was taken before the removal, so this is true when the
+								// removed sink was the last one; the connection point is released
+								// and rebuilt on the next add.
+								if (count <= 1)
+								{
+									Marshal.ReleaseComObject(m_ConnectionPoint);
+									m_ConnectionPoint = null;
+									m_aEventSinkHelpers = null;
+								}
+								return;
+							}
+							num++;
+						}
+						while (num < count);
+					}
+					return;
+				}
+				return;
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public __RuntimeSession_EventProvider(object pContainer)
+		{
+			m_ConnectionPointContainer = (IConnectionPointContainer)pContainer;
+		}
+
+		public void Dispose()
+		{
+			Finalize();
+			GC.SuppressFinalize(this);
+		}
+	}
+}

@@ -1,0 +1,71 @@
+Imports System.IO
+
+Module TIF2PDF
+
+    ''' <summary>
+    ''' Returns the path of the PDF beside the TIF. The path is returned even when conversion
+    ''' failed.
+    ''' </summary>
+    Function TiffToPDF(ByVal TIFfile As String)
+        Dim PDFFile As String
+        Dim taskFolder As String
+
+        taskFolder = Path.GetDirectoryName(TIFfile)
+        PDFFile = Path.GetFileNameWithoutExtension(TIFfile)
+        Dim i As Integer = 0
+        Try
+            'check file if it exists, if yes add number to file name
+            WriteToLogFile("Before converting TIF to PDF check if file exists")
+            ' For example, report.tif with report.pdf and report_1.pdf already present gives
+            ' report_2.pdf.
+            While My.Computer.FileSystem.FileExists(taskFolder & "\" & PDFFile & ".pdf")
+                i = i + 1
+                PDFFile = Path.GetFileNameWithoutExtension(TIFfile) & "_" & i
+            End While
+            If i > 0 Then
+                ' The TIF is renamed to match the numbered PDF name. RenameFile takes a bare
+                ' file name, not a path.
+                My.Computer.FileSystem.RenameFile(Path.GetFullPath(TIFfile), Path.GetFileNameWithoutExtension(TIFfile) & "_" & i & ".tif")
+                TIFfile = taskFolder + "\" + Path.GetFileNameWithoutExtension(TIFfile) & "_" & i & ".tif"
+            End If
+
+            ' A4 with zero margins so that the image can cover the whole page.
+            Dim pdfDoc As New iTextSharp.text.Document(iTextSharp.text.PageSize.A4, 0.0F, 0.0F, 0.0F, 0.0F)
+            Dim pdfWrite As iTextSharp.text.pdf.PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(pdfDoc, New IO.FileStream(taskFolder + "\" + PDFFile + ".pdf", IO.FileMode.Create))
+            Dim tifImage As System.Drawing.Bitmap = New System.Drawing.Bitmap(TIFfile)
+            Dim total As Integer = tifImage.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page)
+
+            pdfDoc.Open()
+            Dim cb As iTextSharp.text.pdf.PdfContentByte = pdfWrite.DirectContent
+
+            ' Each frame of a multi-page TIF becomes one PDF page.
+            For currentFrame As Integer = 0 To total - 1
+                tifImage.SelectActiveFrame(System.Drawing.Imaging.FrameDimension.Page, currentFrame)
+                Dim itsImage As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(tifImage, System.Drawing.Imaging.ImageFormat.Tiff)
+                'scaling and allowing sufficient size for an A4 page (in pixel)
+                'but not too large to avoid activation of Large Object files
+                itsImage.SetAbsolutePosition(0, 0)
+                ' Height and width are scaled separately, so the image is stretched to A4
+                ' without keeping its aspect ratio.
+                itsImage.ScaleAbsoluteHeight(pdfDoc.PageSize.Height)
+                itsImage.ScaleAbsoluteWidth(pdfDoc.PageSize.Width)
+                cb.AddImage(itsImage)
+                pdfDoc.NewPage()
+            Next
+
+            pdfDoc.Close()
+            ' The Bitmap holds the file it was loaded from, so it is disposed before Finally
+            ' deletes the TIF.
+            tifImage.Dispose()
+
+        Catch ex As Exception
+            WriteToLogFile("ERROR: Could not create PDF from TIF")
+        Finally
+            ' The TIF is deleted whether or not the PDF was written.
+            File.Delete(TIFfile)
+        End Try
+
+        Return taskFolder & "\" & PDFFile & ".pdf"
+    End Function
+
+End Module
