@@ -17,7 +17,7 @@ namespace ACDB
 		public virtual extern void BatchOpen(int lRequestingProcessId);
 
 		[DispId(1610809366)]
-		public virtual extern void BatchClose(KfxDbState eNewState, KfxDbQueue eQueue, int lErrorCode, [MarshalAs(UnmanagedType.BStr)] string strErrorText);
+		public virtual extern void BatchClose(DorvolinDbState eNewState, DorvolinDbQueue eQueue, int lErrorCode, [MarshalAs(UnmanagedType.BStr)] string strErrorText);
 
 		/// <summary>
 		/// An empty setup file name is passed when the caller omits it.
@@ -134,7 +134,7 @@ namespace ACDB
 		/// Closes the batch under an explicit module ID instead of the process-based close.
 		/// </summary>
 		[DispId(1610809449)]
-		public virtual extern void BatchCloseWithModuleID([MarshalAs(UnmanagedType.BStr)] string strModuleID, KfxDbState eNewState);
+		public virtual extern void BatchCloseWithModuleID([MarshalAs(UnmanagedType.BStr)] string strModuleID, DorvolinDbState eNewState);
 
 		[DispId(1610809472)]
 		[return: MarshalAs(UnmanagedType.Interface)]

@@ -18,9 +18,9 @@ namespace ACDB
         /// </summary>
         [DispId(1610809349)]
 		public virtual extern void Refresh([In]
-			[Out] ref KfxDbFilter eFilterOptions, [In]
+			[Out] ref DorvolinDbFilter eFilterOptions, [In]
 			[Out] ref int lProcessID, [In]
-			[Out] ref KfxDbState eStates, [In]
+			[Out] ref DorvolinDbState eStates, [In]
 			[Out]
 			[Optional]
 			[DefaultParameterValue(true)] ref bool bUserFilter);

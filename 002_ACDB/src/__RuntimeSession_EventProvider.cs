@@ -115,4 +115,38 @@ namespace ACDB
 			GC.SuppressFinalize(this);
 		}
 	}
+
+	internal sealed partial class __RuntimeSession_EventProvider
+	{
+		event __RuntimeSession_BatchAvailableEventHandler __RuntimeSession_Event.BatchAvailable
+		{
+			add { add_BatchAvailable(value); }
+			remove { remove_BatchAvailable(value); }
+		}
+
+		/// <summary>
+		/// Unadvises every sink still connected and releases the connection point.
+		/// </summary>
+		public void Finalize()
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_ConnectionPoint != null)
+				{
+					foreach (__RuntimeSession_SinkHelper sink in m_aEventSinkHelpers)
+					{
+						m_ConnectionPoint.Unadvise(sink.m_dwCookie);
+					}
+					Marshal.ReleaseComObject(m_ConnectionPoint);
+					m_ConnectionPoint = null;
+					m_aEventSinkHelpers = null;
+				}
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+	}
 }

@@ -1,0 +1,12 @@
+#!/usr/bin/env bash
+# Builds every part and runs all tests under Mono, with a registry of their own.
+set -euo pipefail
+cd "$(dirname "$0")/.."
+dotnet build Backend.slnx -nologo -v:q
+export MONO_IOMAP=all MONO_REGISTRY_PATH=$(mktemp -d)
+set +e
+mono ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe tests/bin/Debug/net48/Tests.dll | tee /tmp/xunit.out
+status=${PIPESTATUS[0]}
+set -e
+awk '/Tests  Total:/ {gsub(",",""); print $3-$7-$5-$9 " passed, " $7+$5 " failed, " $9 " skipped"}' /tmp/xunit.out
+exit $status
