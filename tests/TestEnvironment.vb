@@ -21,7 +21,34 @@ Public Module TestEnvironment
         Registry.SetValue(ConfigKey, "LoggingToFile", "1")
         Registry.SetValue(ConfigKey, "ConvertFiles", "1")
         Execute(Path.Combine(WorkingFolder, "Batch.mdb"), File.ReadAllText(DataFile("Batch.sql")))
+        Environment.SetEnvironmentVariable("ACDB_BATCHES", Directory.CreateDirectory(Path.Combine(WorkingFolder, "batches")).FullName)
+        Dim batchQueue As String = ConfigKey & "\BatchQueue"
+        Registry.SetValue(batchQueue, "WatchFolder", Directory.CreateDirectory(Path.Combine(WorkingFolder, "watch")).FullName & "/")
+        Registry.SetValue(batchQueue, "ErrorFolder", Directory.CreateDirectory(Path.Combine(WorkingFolder, "error")).FullName & "/")
+        Registry.SetValue(batchQueue, "DeleteWatchFile", "0")
+        Registry.SetValue(batchQueue, "OutgoingSMTPsrv", "127.0.0.1")
+        Registry.SetValue(batchQueue, "OutgoingSMTPport", SmtpPort)
+        Registry.SetValue(batchQueue, "OutgoingSMTPencryption", "None")
+        Registry.SetValue(batchQueue, "OutgoingSMTPfromAddress", "backend@localhost")
     End Sub
+
+    ''' <summary>The SMTP server that tests/run.sh starts on 127.0.0.1, and the maildir it delivers to.</summary>
+    Public ReadOnly SmtpPort As String = If(Environment.GetEnvironmentVariable("SMTP_PORT"), "2525")
+    Public ReadOnly SmtpMaildir As String = Environment.GetEnvironmentVariable("SMTP_MAILDIR")
+
+    ''' <summary>The mails delivered to an address so far, as text.</summary>
+    Public Function MailsTo(ByVal address As String) As String()
+        Return Directory.GetFiles(Path.Combine(SmtpMaildir, "new")).Select(Function(f) File.ReadAllText(f)).Where(Function(m) m.Contains("X-RcptTo: " & address)).ToArray()
+    End Function
+
+    ''' <summary>Waits up to a minute for a condition, checking every half second.</summary>
+    Public Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
+        Dim deadline As DateTime = Now.AddMinutes(1)
+        Do Until condition() OrElse Now > deadline
+            Threading.Thread.Sleep(500)
+        Loop
+        Return condition()
+    End Function
 
     Public Function DataFile(ByVal name As String) As String
         Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", name)

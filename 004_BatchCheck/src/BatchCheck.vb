@@ -117,7 +117,7 @@ Public Class BatchCheck
     Sub GetBatchList()
         WriteToLogFile("Try get BatchList.txt")
         'Check for the mailaddress
-        If My.Computer.FileSystem.FileExists(watchfolder & "Batchlist.txt") Then
+        If My.Computer.FileSystem.FileExists(watchfolder & "BatchList.txt") Then
             WriteToLogFile("BatchList.txt is present in " & watchfolder)
             BatchListMail = My.Computer.FileSystem.ReadAllText(watchfolder & "BatchList.txt")
             If Regex.Match(BatchListMail, "@").Success Then
@@ -134,9 +134,9 @@ Public Class BatchCheck
 
                 WriteToLogFile("Try get BatchCollection")
                 m_oBatches = _
-                    m_oRuntimeSession.BatchCollection(ACDB.KfxDbFilter.KFX_DB_NO_FILTER, _
+                    m_oRuntimeSession.get_BatchCollection(ACDB.DorvolinDbFilter.DorvolinDbNoFilter, _
                                                       0, _
-                                                      ACDB.KfxDbState.KFX_DB_NO_STATE_FILTER, _
+                                                      ACDB.DorvolinDbState.DorvolinDbNoStateFilter, _
                                                       True)
 
                 For Each okBtc As Object In m_oBatches
@@ -149,8 +149,8 @@ Public Class BatchCheck
             WriteToLogFile("ERROR: " & ex.Message)
         End Try
         Try
-            WriteToLogFile("Try to delete " & watchfolder & "Batchlist.txt")
-            My.Computer.FileSystem.DeleteFile(watchfolder & "Batchlist.txt")
+            WriteToLogFile("Try to delete " & watchfolder & "BatchList.txt")
+            My.Computer.FileSystem.DeleteFile(watchfolder & "BatchList.txt")
         Catch ex As Exception
             WriteToLogFile("ERROR: " & ex.Message)
         End Try
@@ -159,7 +159,7 @@ Public Class BatchCheck
 
     Sub DeleteBatch(ByVal FullBatchName As String)
         If Not m_oRuntimeSession Is Nothing Then
-            m_oBatches = m_oRuntimeSession.BatchCollection(ACDB.KfxDbFilter.KFX_DB_NO_FILTER, 0, ACDB.KfxDbState.KFX_DB_NO_STATE_FILTER, True)
+            m_oBatches = m_oRuntimeSession.get_BatchCollection(ACDB.DorvolinDbFilter.DorvolinDbNoFilter, 0, ACDB.DorvolinDbState.DorvolinDbNoStateFilter, True)
         End If
         WriteToLogFile("Loop every batch for " & FullBatchName)
         For Each okBtc As Object In m_oBatches
@@ -240,7 +240,7 @@ Public Class BatchCheck
             builder.To.Add(New Limilabs.Mail.Headers.MailBox(BatchListMail, BatchListMail))
             builder.Subject = "BatchList from Kofax"
             builder.Text = "Save this file as DeleteBatch.txt in the watched folder, and include all batches that you want to delete from Kofax"
-            With builder.AddAttachment(WorkingFolder & "\TMP\Batchlist.txt")
+            With builder.AddAttachment(WorkingFolder & "\TMP\BatchList.txt")
                 .ContentType = Limilabs.Mail.Headers.ContentType.TextPlain
             End With
             Dim outlookMessage As Limilabs.Mail.IMail = builder.Create()
@@ -255,7 +255,7 @@ Public Class BatchCheck
                         smtp.Connect(OutgoingSMTPsrv, OutgoingSMTPport)
                         smtp.StartTLS()
                     End If
-                    smtp.UseBestLogin(OutgoingSMTPusername, Encode_Dedode.base64Decode(regEmailPasswordGet))
+                    smtp.UseBestLogin(OutgoingSMTPusername, Encode_Decode.base64Decode(regEmailPasswordGet))
                 End If
                 smtp.SendMessage(outlookMessage)
                 smtp.Close()
