@@ -1,9 +1,12 @@
 #!/usr/bin/env bash
 # Writes registry settings under HKLM\Software\Wow6432Node\Auto Import - Folder\<SUBKEY> into the
-# Mono registry named by MONO_REGISTRY_PATH.   Usage: settings.sh SUBKEY NAME=VALUE ...
+# Mono registry named by MONO_REGISTRY_PATH (a SUBKEY that starts with HKEY_ is a whole key).
+#   Usage: settings.sh SUBKEY NAME=VALUE ...
 set -euo pipefail
 : "${MONO_REGISTRY_PATH:?set MONO_REGISTRY_PATH first}"
-key="HKEY_LOCAL_MACHINE\\Software\\Wow6432Node\\Auto Import - Folder\\$1"; shift
+key="HKEY_LOCAL_MACHINE\\Software\\Wow6432Node\\Auto Import - Folder\\$1"
+[[ $1 == HKEY_* ]] && key=$1
+shift
 code=""
 for pair in "$@"; do
   name=${pair%%=*}; value=${pair#*=}

@@ -4,3 +4,33 @@ CREATE TABLE Batch1 (
     Path TEXT,
     Enabled BOOLEAN
 );
+
+-- Mail profiles of 005_eMailService (StartDownload); booleans are 0 or 1.
+CREATE TABLE eMail (
+    ProfileName TEXT,
+    Enabled BOOLEAN,
+    SRVtype TEXT,
+    MailServer TEXT,
+    Port INTEGER,
+    SSL BOOLEAN,
+    UserName TEXT,
+    Password TEXT,
+    UseSharedMailbox BOOLEAN,
+    SharedMailboxEmail TEXT,
+    InboxFolder TEXT,
+    Filter TEXT,
+    DelMove BOOLEAN,
+    DeleteMoveBox TEXT,
+    DelOldBackupFiles BOOLEAN,
+    DelOldBackupDays INTEGER,
+    FilePath TEXT,
+    FileType TEXT,
+    DownloadOption TEXT
+);
+
+-- Senders who get no auto-reply of a kind (ReplyList.CheckReplyList): 'True' or 'False'.
+CREATE TABLE DoNotReplyList (
+    Reply_email TEXT,
+    Reply_Success TEXT,
+    Reply_Failed TEXT
+);

@@ -184,16 +184,18 @@ Public Class EWS
                                         'Files to be merged are kept in the TMP folder
                                         path = eMailAttachmentPath & "TMP\" & myGUID() & RemoveUnwantedChar(fileAttachment.Name)
                                         My.Computer.FileSystem.CreateDirectory(eMailAttachmentPath & "TMP")
-                                        'Check whether a tif is downloaded
-                                        If path.Contains(UCase(".TIF")) Then
-                                            WriteToLogFile("Try to convert TIF to PDF")
-                                            path = CStr(TIF2PDF.ConvertToPdf(path))
-                                        End If
-                                        savedFileNames.Add(path)
                                     End If
                                     SuccessMail = "1"
                                     WriteToLogFile("Save correct attachment file to " & path)
                                     fileAttachment.Load(path)
+                                    If DownloadOption <> "Attachments only" Then
+                                        'Check whether a tif is downloaded
+                                        If UCase(path).Contains(".TIF") Then
+                                            WriteToLogFile("Try to convert TIF to PDF")
+                                            path = CStr(TIF2PDF.TiffToPDF(path))
+                                        End If
+                                        savedFileNames.Add(path)
+                                    End If
                                     CreateMailIndexFile(path)
                                     WriteToLogFile("Add files to list of OK attachments")
                                     replyAttachmentFiles.Items.Add(New AttachmentItem(fileAttachment.Name, AttachmentFileStatusOK))

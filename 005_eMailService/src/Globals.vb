@@ -85,7 +85,7 @@ Module Globals
     Public AttachmentFileStatusOK As String = "File is ok and imported"
     Public AttachmentFileStatusNG As String = "Wrong filetype, file is not imported"
     Public GraphClient As Microsoft.Graph.GraphServiceClient
-    Public ImportBetweenEmail As String = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Auto Import - Folder\Configuration", "ReplyForward", Nothing)
+    Public ImportBetweenEmail As String = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Auto Import - Folder\Configuration", "ImportBetweenEmail", Nothing)
     ''' <summary>
     ''' Convert.ToDateTime turns a missing value into DateTime.MinValue. Text that cannot be parsed
     ''' throws here instead, which fails the whole module's initialization, not just this field.
@@ -94,6 +94,7 @@ Module Globals
     Public ImportBetweenEndEmail As DateTime = Convert.ToDateTime(My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Auto Import - Folder\Configuration", "ImportBetweenEndEmail", Nothing))
     Public GraphScope As String = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Auto Import - Folder\Configuration", "GraphScope", Nothing)
     Public GraphAuthorityFormat As String = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Auto Import - Folder\Configuration", "GraphAuthorityFormat", Nothing)
+    Public GraphBaseUrl As String = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Auto Import - Folder\Configuration", "GraphBaseUrl", Nothing)
     Public LoggingToFile As String = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Auto Import - Folder\Configuration", "LoggingToFile", Nothing)
     Public LoggingForemail As String = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Auto Import - Folder\Configuration", "LoggingForemail", Nothing)
     Public LogPath As String = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Auto Import - Folder\Configuration", "LogPath", Nothing)

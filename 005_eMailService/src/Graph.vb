@@ -40,7 +40,7 @@ Public Class Graph
                                                                                 requestMessage.Headers.Authorization = New AuthenticationHeaderValue("Bearer", tmpAccessToken)
                                                                             End Function)
 
-            GraphClient = New GraphServiceClient(authenticationProvider, Nothing)
+            GraphClient = New GraphServiceClient(GraphBaseUrl, authenticationProvider, Nothing)
 
         Catch ex As Exception
             WriteToLogFile(ex.Message)
@@ -167,20 +167,21 @@ Public Class Graph
                     Else
                         SavedAttacmhentFile = eMailAttachmentPath & "TMP\" & myGUID() & RemoveUnwantedChar(reciveFile.Name)
                         My.Computer.FileSystem.CreateDirectory(eMailAttachmentPath & "TMP")
-
-                        '- Convert TIF to PDF is needed
-                        If SavedAttacmhentFile.Contains(UCase(".TIF")) Then
-                            WriteToLogFile("Try to convert TIF to PDF")
-                            SavedAttacmhentFile = TIF2PDF.ConvertToPdf(SavedAttacmhentFile)
-                        End If
-
-                        AttachmentPathList.Add(SavedAttacmhentFile)
                     End If
 
                     ' Set once any allowed attachment is saved, and reset to "0" after each mail.
                     SuccessMail = "1"
                     WriteToLogFile("Save correct attachment file to " & SavedAttacmhentFile)
                     System.IO.File.WriteAllBytes(SavedAttacmhentFile, DirectCast(reciveFile, FileAttachment).ContentBytes)
+                    If DownloadOption <> "Attachments only" Then
+                        '- Convert TIF to PDF is needed
+                        If UCase(SavedAttacmhentFile).Contains(".TIF") Then
+                            WriteToLogFile("Try to convert TIF to PDF")
+                            SavedAttacmhentFile = TIF2PDF.TiffToPDF(SavedAttacmhentFile)
+                        End If
+
+                        AttachmentPathList.Add(SavedAttacmhentFile)
+                    End If
 
                     ' One index file is written per saved attachment.
                     CreateMailIndexFile(SavedAttacmhentFile)

@@ -529,17 +529,19 @@ AUTOREPLY:
                                     'save attachment in tmp  
                                     My.Computer.FileSystem.CreateDirectory(eMailAttachmentPath & "TMP")
                                     attachmentPath = eMailAttachmentPath & "TMP\" & UniqueGUID.myGUID() & attachment.SafeFileName
-                                    If attachmentPath.Contains(UCase(".TIF")) Then
-                                        SharedSubs.WriteToLogFile("Try to convert TIF to PDF")
-                                        attachmentPath = TIF2PDF.l(attachmentPath)
-                                    End If
-                                    attachments.Add(attachmentPath)
                                 End If
                                 'Set succesmail to 1 for sending autoreply
                                 SuccessMail = "1"
 
                                 SharedSubs.WriteToLogFile("Save correct attachment file to " & attachmentPath)
                                 attachment.Save(attachmentPath)
+                                If DownloadOption <> "Attachments only" Then
+                                    If UCase(attachmentPath).Contains(".TIF") Then
+                                        SharedSubs.WriteToLogFile("Try to convert TIF to PDF")
+                                        attachmentPath = TIF2PDF.TiffToPDF(attachmentPath)
+                                    End If
+                                    attachments.Add(attachmentPath)
+                                End If
                                 'Create index file for web-enable 
                                 SharedSubs.CreateMailIndexFile(attachmentPath)
                                 'attachment downloaded so add status

@@ -41,7 +41,10 @@ Module TIF2PDF
             ' Each frame of a multi-page TIF becomes one PDF page.
             For currentFrame As Integer = 0 To total - 1
                 tifImage.SelectActiveFrame(System.Drawing.Imaging.FrameDimension.Page, currentFrame)
-                Dim itsImage As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(tifImage, System.Drawing.Imaging.ImageFormat.Tiff)
+                ' iTextSharp.LGPLv2.Core takes no System.Drawing image: the frame goes in as PNG bytes.
+                Dim frame As New IO.MemoryStream()
+                tifImage.Save(frame, System.Drawing.Imaging.ImageFormat.Png)
+                Dim itsImage As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(frame.ToArray())
                 'scaling and allowing sufficient size for an A4 page (in pixel)
                 'but not too large to avoid activation of Large Object files
                 itsImage.SetAbsolutePosition(0, 0)

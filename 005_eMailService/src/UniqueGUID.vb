@@ -33,7 +33,7 @@ Module UniqueGUID
             UniqueIDname = Now.Minute & Left(Guid.NewGuid.ToString(), 5)
         End Try
         'Check if empty
-        If UniqueIDname = "" Then UniqueIDname = UniqueIDname = Now.Minute & Left(Guid.NewGuid.ToString(), 5)
+        If UniqueIDname = "" Then UniqueIDname = Now.Minute & Left(Guid.NewGuid.ToString(), 5)
         'Replace Illegal Characters
         UniqueIDname = System.Text.RegularExpressions.Regex.Replace(UniqueIDname, "[^0-9a-zA-Z.@_# ]+?", "_")
         ' Each character other than letters, digits, '.', '@', '_', '#' and space has already been
