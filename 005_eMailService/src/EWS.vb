@@ -92,6 +92,7 @@ Public Class EWS
 
 
                 MailUID = Left(inboxItem.Id.ToString, 10)
+                savedFileNames.Clear()
                 If email.Subject = Nothing Then
                     OutgoingSMTPsubject = "Nothing"
                 Else

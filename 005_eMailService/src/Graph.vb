@@ -106,6 +106,7 @@ Public Class Graph
 
         ' Only the first page of at most 100 messages is handled in one call.
         For Each ReceivedMail As Message In messages
+            AttachmentPathList.Clear()
             ' A missing subject gets the text "Nothing" so the log and the reply always have a
             ' value.
             If ReceivedMail.Subject = Nothing Then

@@ -160,6 +160,7 @@ nextrow:
                 For Each uid As String In uids
                     'Get UID mailserver
                     MailUID = uid
+                    attachments.Clear()
                     'Get email
                     Dim email As IMail = New MailBuilder().CreateFromEml(pop3Client.GetMessageByUID(uid))
 
@@ -419,6 +420,7 @@ AUTOREPLY:
                     SharedSubs.WriteToLogFile("Get every mail")
                     'Get UID mailserver
                     MailUID = uid
+                    attachments.Clear()
 
                     'Get email
                     Dim bytes As Byte() = imapClient.GetMessageByUID(uid)

@@ -243,10 +243,10 @@ Module SharedSubs
             End If
 
             ' The subject can contain path parts such as "..\". GetFullPath resolves them, and the
-            ' prefix check rejects any result outside outputfolder. The trailing backslash on
+            ' prefix check rejects any result outside outputfolder. The trailing separator on
             ' outputBase stops a sibling like "out2" from matching "out".
             Dim htmlFile As String = Path.GetFullPath(outputfolder & "\" & MyEMLname & ".htm")
-            Dim outputBase As String = Path.GetFullPath(outputfolder).TrimEnd("\"c) & "\"
+            Dim outputBase As String = Path.GetFullPath(outputfolder).TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
             If Not htmlFile.StartsWith(outputBase, StringComparison.OrdinalIgnoreCase) Then
                 WriteToLogFile("ERROR: Could not create PDF from EML, HTML file is outside " & outputfolder)
                 Exit Sub

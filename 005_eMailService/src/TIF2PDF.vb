@@ -32,7 +32,7 @@ Module TIF2PDF
             ' A4 with zero margins so that the image can cover the whole page.
             Dim pdfDoc As New iTextSharp.text.Document(iTextSharp.text.PageSize.A4, 0.0F, 0.0F, 0.0F, 0.0F)
             Dim pdfWrite As iTextSharp.text.pdf.PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(pdfDoc, New IO.FileStream(taskFolder + "\" + PDFFile + ".pdf", IO.FileMode.Create))
-            Dim tifImage As System.Drawing.Bitmap = New System.Drawing.Bitmap(TIFfile)
+            Dim tifImage As System.Drawing.Bitmap = New System.Drawing.Bitmap(Path.GetFullPath(TIFfile))
             Dim total As Integer = tifImage.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page)
 
             pdfDoc.Open()
