@@ -57,6 +57,7 @@ service stats {
   }
 }
 CONF
+chmod a+rx "$dir" "$dir/dovecot"
 chmod -R a+rwX "$dir/mailboxes"
 dovecot -c "$dir/dovecot/dovecot.conf"
 /usr/bin/python3 -m aiosmtpd -n -l "127.0.0.1:$SMTP_PORT" -c aiosmtpd.handlers.Mailbox "$dir/smtp" > "$dir/smtp.log" 2>&1 &

@@ -30,11 +30,25 @@ Public Module TestEnvironment
         Registry.SetValue(batchQueue, "OutgoingSMTPport", SmtpPort)
         Registry.SetValue(batchQueue, "OutgoingSMTPencryption", "None")
         Registry.SetValue(batchQueue, "OutgoingSMTPfromAddress", "backend@localhost")
+        For Each setting As String In {"e-MailSyncTime=60000", "SaveUnknownAttachment=1", "CreateIndexFile=1", "BackUpeMailOnDisk=1", "BackUpeMailDeleteAfter=30", "DelChar=_",
+                                       "OutgoingSMTPsrv=127.0.0.1", "OutgoingSMTPport=" & SmtpPort, "OutgoingSMTPencryption=None", "OutgoingSMTPfromAddress=import@localhost",
+                                       "EnableAutoReply=1", "AutoReplySuccess=1", "AutoReplyFailure=1", "AuthenticationYESNO=0"}
+            Registry.SetValue(ConfigKey, setting.Split("="c)(0), setting.Split("="c)(1))
+        Next
+        Registry.SetValue(ConfigKey, "SaveUnknownAttachmentPath", Directory.CreateDirectory(Path.Combine(WorkingFolder, "unknown")).FullName & "/")
+        Registry.SetValue(ConfigKey, "BackUpeMailPath", Directory.CreateDirectory(Path.Combine(WorkingFolder, "backup")).FullName & "/")
+        Registry.SetValue(ConfigKey.Replace("Configuration", "email"), "emailErrorFolder", Directory.CreateDirectory(Path.Combine(WorkingFolder, "mailerror")).FullName & "/")
+        Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Auto Import - Folder\Engine", "CheckStartOK", "1")
+        For Each tool As String In Directory.GetFiles(DataFile("WorkingFolder"))
+            File.Copy(tool, Path.Combine(WorkingFolder, Path.GetFileName(tool)))
+            Diagnostics.Process.Start("chmod", "+x """ & Path.Combine(WorkingFolder, Path.GetFileName(tool)) & """").WaitForExit()
+        Next
     End Sub
 
-    ''' <summary>The SMTP server that tests/run.sh starts on 127.0.0.1, and the maildir it delivers to.</summary>
-    Public ReadOnly SmtpPort As String = If(Environment.GetEnvironmentVariable("SMTP_PORT"), "2525")
-    Public ReadOnly SmtpMaildir As String = Environment.GetEnvironmentVariable("SMTP_MAILDIR")
+    ''' <summary>The servers that tests/run.sh starts on 127.0.0.1 (servers.sh): SMTP delivers into Servers/smtp, POP3 and IMAP serve Servers/mailboxes.</summary>
+    Public ReadOnly Servers As String = Environment.GetEnvironmentVariable("SERVERS")
+    Public ReadOnly SmtpPort As String = Environment.GetEnvironmentVariable("SMTP_PORT")
+    Public ReadOnly SmtpMaildir As String = Path.Combine(Servers, "smtp")
 
     ''' <summary>The mails delivered to an address so far, as text.</summary>
     Public Function MailsTo(ByVal address As String) As String()

@@ -1,0 +1,144 @@
+Imports Microsoft.Win32
+Imports MimeKit
+
+Public Class eMailTests
+    Public Sub New()
+        Prepare()
+    End Sub
+
+    ''' <summary>Puts a mail with the data files attached into a maildir folder (new, or cur when seen).</summary>
+    Public Shared Function Deliver(ByVal folder As String, ByVal from As String, ByVal subject As String, ParamArray files() As String) As String
+        Dim body As New BodyBuilder With {.TextBody = subject & " body text", .HtmlBody = "<p>" & subject & " body text</p>"}
+        For Each name As String In files
+            body.Attachments.Add(DataFile(name))
+        Next
+        Dim message As New MimeMessage()
+        message.From.Add(MailboxAddress.Parse(from))
+        message.To.Add(MailboxAddress.Parse("import@example.com"))
+        message.Subject = subject
+        message.Body = body.ToMessageBody()
+        Dim file As String = Path.Combine(folder, Guid.NewGuid().ToString("N") & ".eml")
+        Directory.CreateDirectory(folder)
+        message.WriteTo(file)
+        Diagnostics.Process.Start("chmod", "-R a+rwX """ & Path.GetDirectoryName(folder) & """").WaitForExit()
+        Return file
+    End Function
+
+    ''' <summary>Makes the profile the only enabled row of the eMail table; returns its import folder.</summary>
+    Public Shared Function AddProfile(ByVal name As String, ByVal type As String, ByVal port As String, ByVal fileType As String, ByVal downloadOption As String, Optional ByVal filter As String = "All", Optional ByVal moveBox As String = "") As String
+        Dim importFolder As String = NewFolder("import-" & name) & "/"
+        Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "UPDATE eMail SET Enabled = 0")
+        Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "INSERT INTO eMail (ProfileName, Enabled, SRVtype, MailServer, Port, SSL, UserName, Password, UseSharedMailbox, SharedMailboxEmail, InboxFolder, Filter, DelMove, DeleteMoveBox, DelOldBackupFiles, DelOldBackupDays, FilePath, FileType, DownloadOption) VALUES (?, 1, ?, '127.0.0.1', ?, 0, ?, ?, 0, '', 'INBOX', ?, ?, ?, ?, 2, ?, ?, ?)",
+                name, type, port, name, name, filter, moveBox <> "", moveBox, moveBox <> "", importFolder, fileType, downloadOption)
+        Return importFolder
+    End Function
+
+    Public Shared Sub RunDownload()
+        Using service As New Global.eMailService.Service1()
+            service.Timer1.Stop()
+            service.StartDownload()
+        End Using
+    End Sub
+
+    Private Shared Function Mailbox(ByVal user As String, ByVal ParamArray folder() As String) As String
+        Return Path.Combine({Servers, "mailboxes", user}.Concat(folder).ToArray())
+    End Function
+
+    Private Shared Function Pages(ByVal pdf As String) As Integer
+        Return New iTextSharp.text.pdf.PdfReader(pdf).NumberOfPages
+    End Function
+
+    ''' <summary>The text of one page, by poppler's pdftotext.</summary>
+    Private Shared Function PageText(ByVal pdf As String, ByVal page As Integer) As String
+        Dim info As New Diagnostics.ProcessStartInfo("pdftotext", $"-f {page} -l {page} ""{pdf}"" -") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p As Diagnostics.Process = Diagnostics.Process.Start(info)
+            Return p.StandardOutput.ReadToEnd()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub Pop3_SavesTheAttachmentsOfTheFileType_AndDeletesTheMails()
+        Dim import As String = AddProfile("pop3", "POP3", Environment.GetEnvironmentVariable("POP3_PORT"), "PDF,TIF", "Attachments only")
+        Deliver(Mailbox("pop3", "new"), "alice@example.com", "Pop3 invoices", "invoice-a.pdf", "invoice-b.pdf")
+        Deliver(Mailbox("pop3", "new"), "bob@example.com", "Pop3 invoice and tool", "invoice-a.pdf", "tool.exe")
+
+        RunDownload()
+
+        Assert.Equal(3, Directory.GetFiles(import, "*.pdf").Length)
+        Assert.Equal(3, Directory.GetFiles(import, "*.txt").Length)
+        Assert.Single(Directory.GetFiles(Path.Combine(WorkingFolder, "unknown", "pop3"), "*tool.exe"))
+        Assert.Equal(2, Directory.GetFiles(Path.Combine(WorkingFolder, "backup", "pop3"), "*.eml").Count(Function(f) File.ReadAllText(f).Contains("Subject: Pop3 invoice")))
+        Assert.Empty(Directory.GetFiles(Mailbox("pop3", "new")).Concat(Directory.GetFiles(Mailbox("pop3", "cur"))))
+    End Sub
+
+    <Fact>
+    Public Sub Imap_MergesTheBodyWithTheAttachments_AndMovesTheUnseenMails()
+        Dim import As String = AddProfile("imap", "IMAP", Environment.GetEnvironmentVariable("IMAP_PORT"), "PDF,TIF", "email and attachments in one file (email last page)", "Unseen", "Processed")
+        Deliver(Mailbox("imap", "new"), "carol@example.com", "Invoice and scan", "invoice-a.pdf", "scan.tif")
+        For Each part As String In {"cur", "new", "tmp"}
+            Directory.CreateDirectory(Mailbox("imap", ".Processed", part))
+        Next
+        Dim seen As String = Deliver(Mailbox("imap", "cur"), "dave@example.com", "Already seen", "invoice-b.pdf")
+        File.Move(seen, seen & ":2,S")
+
+        RunDownload()
+
+        Dim merged As String = Assert.Single(Directory.GetFiles(import, "*Merged.pdf"))
+        Assert.Equal(3, Pages(merged))
+        Assert.Contains("Invoice and scan body text", PageText(merged, 3))
+        Assert.Single(Directory.GetFiles(Mailbox("imap", ".Processed", "cur")))
+        Assert.Single(Directory.GetFiles(Mailbox("imap", "cur")))
+    End Sub
+
+    <Fact>
+    Public Sub SeparateFiles_MergeTheBodyWithEachAttachment()
+        Dim import As String = AddProfile("pop3", "POP3", Environment.GetEnvironmentVariable("POP3_PORT"), "PDF", "email and attachments in separate files (email first page)")
+        Deliver(Mailbox("pop3", "new"), "alice@example.com", "Two invoices", "invoice-a.pdf", "invoice-b.pdf")
+
+        RunDownload()
+
+        Dim merged As String() = Directory.GetFiles(import, "*Merged.pdf")
+        Assert.Equal(2, merged.Length)
+        Assert.All(merged, Sub(f) Assert.Equal(2, Pages(f)))
+    End Sub
+
+    <Fact>
+    Public Sub EmailOnly_ImportsTheBodyAsPdf()
+        Dim import As String = AddProfile("pop3", "POP3", Environment.GetEnvironmentVariable("POP3_PORT"), "email", "email only")
+        Deliver(Mailbox("pop3", "new"), "erin@example.com", "Body only", "invoice-a.pdf")
+
+        RunDownload()
+
+        Dim body As String = Assert.Single(Directory.GetFiles(import, "*_mail.PDF"))
+        Assert.Equal(1, Pages(body))
+    End Sub
+
+    <Fact>
+    Public Sub BatchFileProfile_SavesTheAttachmentIntoTheBatchQueueWatchFolder()
+        AddProfile("batchlist", "IMAP", Environment.GetEnvironmentVariable("IMAP_PORT"), "BatchList.txt", "Attachments only")
+        Dim list As String = Path.Combine(WorkingFolder, "BatchList.txt")
+        File.WriteAllText(list, "someone@example.com")
+        Deliver(Mailbox("batchlist", "new"), "frank@example.com", "Batch list please", list)
+        Dim watched As String = Path.Combine(Registry.GetValue(ConfigKey & "\BatchQueue", "WatchFolder", Nothing), "BatchList.txt")
+
+        RunDownload()
+
+        Assert.Equal("someone@example.com", File.ReadAllText(watched))
+        File.Delete(watched)
+    End Sub
+
+    <Fact>
+    Public Sub StartDownload_WithoutCheckStartOK_FetchesNothing()
+        AddProfile("pop3", "POP3", Environment.GetEnvironmentVariable("POP3_PORT"), "PDF", "Attachments only")
+        Dim mail As String = Deliver(Mailbox("pop3", "new"), "gina@example.com", "Not yet", "invoice-a.pdf")
+        Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Auto Import - Folder\Engine", "CheckStartOK", "0")
+        Try
+            RunDownload()
+        Finally
+            Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Auto Import - Folder\Engine", "CheckStartOK", "1")
+        End Try
+
+        Assert.True(File.Exists(mail))
+        File.Delete(mail)
+    End Sub
+End Class
