@@ -39,10 +39,13 @@ Public Module TestEnvironment
         Registry.SetValue(ConfigKey, "BackUpeMailPath", Directory.CreateDirectory(Path.Combine(WorkingFolder, "backup")).FullName & "/")
         Registry.SetValue(ConfigKey.Replace("Configuration", "email"), "emailErrorFolder", Directory.CreateDirectory(Path.Combine(WorkingFolder, "mailerror")).FullName & "/")
         Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Auto Import - Folder\Engine", "CheckStartOK", "1")
-        For Each tool As String In Directory.GetFiles(DataFile("WorkingFolder"))
-            File.Copy(tool, Path.Combine(WorkingFolder, Path.GetFileName(tool)))
-            Diagnostics.Process.Start("chmod", "+x """ & Path.Combine(WorkingFolder, Path.GetFileName(tool)) & """").WaitForExit()
+        ' The files that the parts' WorkingFolder holds (tools, mail bodies, templates).
+        For Each shipped As String In Directory.GetFiles(DataFile("WorkingFolder"), "*", SearchOption.AllDirectories)
+            Dim target As String = Path.Combine(WorkingFolder, shipped.Substring(DataFile("WorkingFolder").Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
+            File.Copy(shipped, target)
         Next
+        Diagnostics.Process.Start("chmod", "+x """ & WorkingFolder & """/wkhtmltopdf.exe").WaitForExit()
     End Sub
 
     ''' <summary>The servers that tests/run.sh starts on 127.0.0.1 (servers.sh): SMTP delivers into Servers/smtp, POP3 and IMAP serve Servers/mailboxes.</summary>

@@ -142,3 +142,42 @@ Public Class eMailTests
         File.Delete(mail)
     End Sub
 End Class
+
+Public Class AutoReplyTests
+    Public Sub New()
+        Prepare()
+    End Sub
+
+    <Fact>
+    Public Sub Replies_TellEachSenderWhatWasImported_ButNotThoseOnTheDoNotReplyList()
+        eMailTests.AddProfile("replies", "IMAP", Environment.GetEnvironmentVariable("IMAP_PORT"), "PDF", "Attachments only")
+        Dim inbox As String = Path.Combine(Servers, "mailboxes", "replies", "new")
+        eMailTests.Deliver(inbox, "one.pdf@example.com", "One invoice", "invoice-a.pdf")
+        eMailTests.Deliver(inbox, "only.exe@example.com", "Only a program", "tool.exe")
+        eMailTests.Deliver(inbox, "three.files@example.com", "Three files", "invoice-a.pdf", "invoice-b.pdf", "tool.exe")
+        ' Both are listed for failure replies only.
+        Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "INSERT INTO DoNotReplyList (Reply_email, Reply_Success, Reply_Failed) VALUES ('only.exe@example.com', 'False', 'True'), ('one.pdf@example.com', 'False', 'True')")
+
+        eMailTests.RunDownload()
+
+        Dim success As String = Assert.Single(MailsTo("one.pdf@example.com"))
+        Assert.Contains("Subject: Re: One invoice", success)
+        Assert.Contains("were received and imported", success)
+        Assert.Empty(MailsTo("only.exe@example.com"))
+        Dim listing As String = Assert.Single(MailsTo("three.files@example.com"))
+        Assert.Contains("Subject: Re: Three files", listing)
+        Assert.Contains("<tr><th>File Names</th><th>Status</th></tr>", listing)
+        Assert.Contains("<tr><td>invoice-b.pdf</td><td>File is ok and imported</td></tr>", listing)
+        Assert.Contains("<tr><td>tool.exe</td><td>Wrong filetype, file is not imported</td></tr>", listing)
+    End Sub
+
+    <Fact>
+    Public Sub AMailWithNothingImported_GetsTheFailureReply()
+        eMailTests.AddProfile("replies", "IMAP", Environment.GetEnvironmentVariable("IMAP_PORT"), "PDF", "Attachments only")
+        eMailTests.Deliver(Path.Combine(Servers, "mailboxes", "replies", "new"), "failed@example.com", "Wrong type", "tool.exe")
+
+        eMailTests.RunDownload()
+
+        Assert.Contains("No file of it could be imported", Assert.Single(MailsTo("failed@example.com")))
+    End Sub
+End Class

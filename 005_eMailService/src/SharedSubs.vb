@@ -84,7 +84,7 @@ Module SharedSubs
                 If AutoReplySuccess Then
                     WriteToLogFile("AutoReplySuccess = true then send success autoreply")
                     'Check the DoNotReply List
-                    If ReplyList.CheckReplyList(OutgoingSMTPtoAddress, "success") Then
+                    If ReplyList.CheckReplyList(OutgoingSMTPtoAddress, "Success") Then
                         WriteToLogFile("email exists in the Do not Reply list, Success mail is not sent.")
                         Exit Sub
                     Else
