@@ -181,3 +181,30 @@ Public Class AutoReplyTests
         Assert.Contains("No file of it could be imported", Assert.Single(MailsTo("failed@example.com")))
     End Sub
 End Class
+
+Public Class EwsTests
+    Public Sub New()
+        Prepare()
+    End Sub
+
+    <Fact>
+    Public Sub Ews_FetchesTheUnreadMailsOfTheFolder_AndMovesThem()
+        Dim mailbox As String = NewFolder("ews")
+        Dim import As String = eMailTests.AddProfile("ews", "EWS", "0", "PDF", "All Attachments in one file (No email)", "Unseen", "Processed")
+        Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "UPDATE eMail SET MailServer = ?, InboxFolder = 'Scans' WHERE ProfileName = 'ews'", New Uri(mailbox).AbsoluteUri)
+        Dim inbox As String = Path.Combine(mailbox, "Inbox", "Scans")
+        Directory.CreateDirectory(Path.Combine(mailbox, "Processed"))
+        Dim unread As String = eMailTests.Deliver(inbox, "harry@example.com", "Two for EWS", "invoice-a.pdf", "invoice-b.pdf")
+        Dim read As String = eMailTests.Deliver(inbox, "ian@example.com", "Read before", "invoice-a.pdf")
+        File.WriteAllText(read & ".read", "")
+
+        eMailTests.RunDownload()
+
+        Assert.Equal(2, New iTextSharp.text.pdf.PdfReader(Assert.Single(Directory.GetFiles(import, "*Merged.pdf"))).NumberOfPages)
+        Dim moved As String = Path.Combine(mailbox, "Processed", Path.GetFileName(unread))
+        Assert.True(File.Exists(moved))
+        Assert.True(File.Exists(moved & ".read"))
+        Assert.Equal({read}, Directory.GetFiles(inbox, "*.eml"))
+        Assert.Single(MailsTo("harry@example.com"))
+    End Sub
+End Class
