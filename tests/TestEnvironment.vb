@@ -32,7 +32,8 @@ Public Module TestEnvironment
         Registry.SetValue(batchQueue, "OutgoingSMTPfromAddress", "backend@localhost")
         For Each setting As String In {"e-MailSyncTime=60000", "SaveUnknownAttachment=1", "CreateIndexFile=1", "BackUpeMailOnDisk=1", "BackUpeMailDeleteAfter=30", "DelChar=_",
                                        "OutgoingSMTPsrv=127.0.0.1", "OutgoingSMTPport=" & SmtpPort, "OutgoingSMTPencryption=None", "OutgoingSMTPfromAddress=import@localhost",
-                                       "EnableAutoReply=1", "AutoReplySuccess=1", "AutoReplyFailure=1", "AuthenticationYESNO=0"}
+                                       "EnableAutoReply=1", "AutoReplySuccess=1", "AutoReplyFailure=1", "AuthenticationYESNO=0",
+                                       "GraphAuthorityFormat=https://127.0.0.1:9/{0}", "GraphBaseUrl=http://127.0.0.1:9/v1.0", "GraphScope=https://graph.microsoft.com/.default"}
             Registry.SetValue(ConfigKey, setting.Split("="c)(0), setting.Split("="c)(1))
         Next
         Registry.SetValue(ConfigKey, "SaveUnknownAttachmentPath", Directory.CreateDirectory(Path.Combine(WorkingFolder, "unknown")).FullName & "/")

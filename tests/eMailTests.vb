@@ -208,3 +208,26 @@ Public Class EwsTests
         Assert.Single(MailsTo("harry@example.com"))
     End Sub
 End Class
+
+Public Class GraphTests
+    Public Sub New()
+        Prepare()
+    End Sub
+
+    <Fact>
+    Public Sub AFailingGraphDownload_IsLogged_AndTheNextProfileIsFetched()
+        eMailTests.AddProfile("graph", "Graph", "0", "PDF", "Attachments only")
+        Dim import As String = eMailTests.AddProfile("pop3", "POP3", Environment.GetEnvironmentVariable("POP3_PORT"), "PDF", "Attachments only")
+        Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "UPDATE eMail SET Enabled = 1 WHERE ProfileName = 'graph'")
+        eMailTests.Deliver(Path.Combine(Servers, "mailboxes", "pop3", "new"), "after.graph@example.com", "After Graph", "invoice-a.pdf")
+        Dim log As String = Path.Combine(WorkingFolder, "Logs", $"{Now.Year}-{Now.Month}-{Now.Day}-email.log")
+        Dim logged As Integer = File.ReadAllLines(log).Length
+
+        eMailTests.RunDownload()
+
+        Dim graphPart As String() = File.ReadAllLines(log).Skip(logged).SkipWhile(Function(l) Not l.EndsWith("email type is Graph")).TakeWhile(Function(l) Not l.EndsWith("email type is POP3")).ToArray()
+        Assert.NotEmpty(graphPart)
+        Assert.Contains(graphPart, Function(l) l.Contains(" ERROR: "))
+        Assert.Single(Directory.GetFiles(import, "*.pdf"))
+    End Sub
+End Class

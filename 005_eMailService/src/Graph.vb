@@ -28,7 +28,7 @@ Public Class Graph
     ''' The token is fetched once and captured by the delegate, so every request from this client
     ''' carries that same token.
     ''' </summary>
-    Public Async Sub LoadGraphClient()
+    Public Async Function LoadGraphClient() As Task
         WriteToLogFile("try to Load Graph Client")
         Try
 
@@ -45,7 +45,7 @@ Public Class Graph
         Catch ex As Exception
             WriteToLogFile(ex.Message)
         End Try
-    End Sub
+    End Function
 
 
     ''' <summary>
@@ -92,7 +92,7 @@ Public Class Graph
         Return FolderID
     End Function
 
-    Public Shared Async Sub DownloadGraphMailAsync()
+    Public Shared Async Function DownloadGraphMailAsync() As Task
         Dim messages As IUserMessagesCollectionPage
 
         WriteToLogFile("Start Graph download from profile " & emailProfileName)
@@ -132,8 +132,6 @@ Public Class Graph
             OutgoingSMTPbody = ReceivedMail.Body.Content
 
 
-            AttacmentFileCount = ReceivedMail.Attachments.Count
-            WriteToLogFile("Attachment Count = " & AttacmentFileCount)
 
             Dim AttachmentsLists As AttachmentFiles
             AttachmentsLists = New AttachmentFiles
@@ -151,6 +149,9 @@ Public Class Graph
             End If
 
             Dim attachments = Await GraphClient.Users(SharedMailboxEmail).Messages(ReceivedMail.Id).Attachments.Request().GetAsync()
+            ' The listed messages carry no attachments, so they are counted as fetched.
+            AttacmentFileCount = attachments.Count
+            WriteToLogFile("Attachment Count = " & AttacmentFileCount)
 
             For Each reciveFile As Attachment In attachments
                 ' InStrRev gives the 1-based position of the last dot, which as a 0-based
@@ -250,7 +251,7 @@ Public Class Graph
             SuccessMail = "0"
             WriteToLogFile("Reset successmail value and goto next file")
         Next
-    End Sub
+    End Function
 
 End Class '- Main Class
 

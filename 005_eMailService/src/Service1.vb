@@ -93,6 +93,15 @@ Public Class Service1
                 ElseIf eMailType = "EWS" Then
                     SharedSubs.WriteToLogFile("email type is EWS")
                     EWS.Download()
+                ElseIf eMailType = "Graph" Then
+                    SharedSubs.WriteToLogFile("email type is Graph")
+                    Try
+                        Dim graphDownload As New Graph
+                        graphDownload.LoadGraphClient().Wait()
+                        Graph.DownloadGraphMailAsync().Wait()
+                    Catch ex As Exception
+                        SharedSubs.WriteToLogFile("ERROR: " & ex.GetBaseException().Message)
+                    End Try
                 Else
                     SharedSubs.WriteToLogFile("No emailtype found, eMailType = " & eMailType)
                 End If

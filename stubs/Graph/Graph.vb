@@ -214,7 +214,6 @@ Namespace Microsoft.Graph
         Public Property ToRecipients As IEnumerable(Of Recipient)
         Public Property Body As ItemBody
         Public Property IsRead As Boolean?
-        Public Property Attachments As List(Of Attachment)
 
         Public Sub New()
         End Sub
@@ -227,7 +226,6 @@ Namespace Microsoft.Graph
             ToRecipients = If(json("toRecipients"), New JArray()).Select(Function(r) New Recipient(r)).ToList()
             If json("body") IsNot Nothing Then Body = New ItemBody With {.Content = CStr(json("body")("content"))}
             If json("isRead") IsNot Nothing Then IsRead = CBool(json("isRead"))
-            If json("attachments") IsNot Nothing Then Attachments = json("attachments").Cast(Of JObject)().Select(AddressOf Attachment.FromJson).ToList()
         End Sub
     End Class
 
