@@ -1,8 +1,22 @@
 -- Batch.mdb as a SQLite file for the Jet stand-in (stubs/Jet): only the tables and columns the
 -- parts read or write. Make it with: sqlite3 WorkingFolder/Batch.mdb < schema/Batch.sql
+-- Import profiles: 001_Convert reads Path and Enabled, 003_AutoImport all of them.
 CREATE TABLE Batch1 (
+    ProfileName TEXT,
     Path TEXT,
-    Enabled BOOLEAN
+    Enabled BOOLEAN,
+    FileTypes TEXT,
+    FormType TEXT,
+    BatchDescription TEXT,
+    Separation TEXT,
+    CSVfile TEXT,
+    BatchFieldsEnabled TEXT,
+    BatchFieldName01 TEXT,
+    BatchFieldValue01 TEXT,
+    BatchFieldName02 TEXT,
+    BatchFieldValue02 TEXT,
+    BatchFieldName03 TEXT,
+    BatchFieldValue03 TEXT
 );
 
 -- Mail profiles of 005_eMailService (StartDownload); booleans are 0 or 1.

@@ -227,20 +227,34 @@ Namespace Limilabs.Mail.Templates
 
         Public Function Render() As String
             Dim repeated As String = System.Text.RegularExpressions.Regex.Replace(text, "\[foreach (\w+)\]([\s\S]*?)\[end\]",
-                Function(m) String.Concat(DirectCast(Value(m.Groups(1).Value, data), IEnumerable).Cast(Of Object)().Select(Function(item) Fill(m.Groups(2).Value, item))))
+                Function(m)
+                    Dim items As Object = Nothing
+                    TryValue(m.Groups(1).Value, data, items)
+                    Return String.Concat(DirectCast(items, IEnumerable).Cast(Of Object)().Select(Function(item) Fill(m.Groups(2).Value, item)))
+                End Function)
             Return Fill(repeated, data)
         End Function
 
+        ''' <summary>A name the source has gives its value (empty for Nothing); else the permanent data's; else it stays.</summary>
         Private Function Fill(ByVal block As String, ByVal source As Object) As String
-            Return System.Text.RegularExpressions.Regex.Replace(block, "\[(\w+)\]", Function(m) Convert.ToString(If(Value(m.Groups(1).Value, source), If(Value(m.Groups(1).Value, permanentData), m.Value))))
+            Return System.Text.RegularExpressions.Regex.Replace(block, "\[(\w+)\]",
+                Function(m)
+                    Dim found As Object = Nothing
+                    If TryValue(m.Groups(1).Value, source, found) OrElse TryValue(m.Groups(1).Value, permanentData, found) Then Return Convert.ToString(found)
+                    Return m.Value
+                End Function)
         End Function
 
-        Private Shared Function Value(ByVal name As String, ByVal source As Object) As Object
-            If source Is Nothing Then Return Nothing
+        Private Shared Function TryValue(ByVal name As String, ByVal source As Object, ByRef value As Object) As Boolean
+            If source Is Nothing Then Return False
             Dim field As Reflection.FieldInfo = source.GetType().GetField(name)
-            If field IsNot Nothing Then Return field.GetValue(source)
             Dim prop As Reflection.PropertyInfo = source.GetType().GetProperty(name)
-            Return If(prop Is Nothing, Nothing, prop.GetValue(source))
+            If field IsNot Nothing Then
+                value = field.GetValue(source)
+            ElseIf prop IsNot Nothing Then
+                value = prop.GetValue(source)
+            End If
+            Return field IsNot Nothing OrElse prop IsNot Nothing
         End Function
     End Class
 End Namespace
