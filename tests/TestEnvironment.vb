@@ -17,37 +17,42 @@ Public Module TestEnvironment
         WorkingFolder = Path.Combine(Path.GetTempPath(), "backend-tests-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(WorkingFolder, "Logs"))
         Directory.CreateDirectory(Path.Combine(WorkingFolder, "TMP"))
-        Registry.SetValue(ConfigKey, "WorkingFolder", WorkingFolder)
-        Registry.SetValue(ConfigKey, "LoggingToFile", "1")
-        Registry.SetValue(ConfigKey, "ConvertFiles", "1")
         Execute(Path.Combine(WorkingFolder, "Batch.mdb"), File.ReadAllText(DataFile("Batch.sql")))
-        Environment.SetEnvironmentVariable("ACDB_BATCHES", Directory.CreateDirectory(Path.Combine(WorkingFolder, "batches")).FullName)
-        Dim batchQueue As String = ConfigKey & "\BatchQueue"
-        Registry.SetValue(batchQueue, "WatchFolder", Directory.CreateDirectory(Path.Combine(WorkingFolder, "watch")).FullName & "/")
-        Registry.SetValue(batchQueue, "ErrorFolder", Directory.CreateDirectory(Path.Combine(WorkingFolder, "error")).FullName & "/")
-        Registry.SetValue(batchQueue, "DeleteWatchFile", "0")
-        Registry.SetValue(batchQueue, "OutgoingSMTPsrv", "127.0.0.1")
-        Registry.SetValue(batchQueue, "OutgoingSMTPport", SmtpPort)
-        Registry.SetValue(batchQueue, "OutgoingSMTPencryption", "None")
-        Registry.SetValue(batchQueue, "OutgoingSMTPfromAddress", "backend@localhost")
-        For Each setting As String In {"e-MailSyncTime=60000", "SaveUnknownAttachment=1", "CreateIndexFile=1", "BackUpeMailOnDisk=1", "BackUpeMailDeleteAfter=30", "DelChar=_",
-                                       "OutgoingSMTPsrv=127.0.0.1", "OutgoingSMTPport=" & SmtpPort, "OutgoingSMTPencryption=None", "OutgoingSMTPfromAddress=import@localhost",
-                                       "EnableAutoReply=1", "AutoReplySuccess=1", "AutoReplyFailure=1", "AuthenticationYESNO=0",
-                                       "GraphAuthorityFormat=https://127.0.0.1:9/{0}", "GraphBaseUrl=http://127.0.0.1:9/v1.0", "GraphScope=https://graph.microsoft.com/.default"}
-            Registry.SetValue(ConfigKey, setting.Split("="c)(0), setting.Split("="c)(1))
-        Next
-        Registry.SetValue(ConfigKey, "SaveUnknownAttachmentPath", Directory.CreateDirectory(Path.Combine(WorkingFolder, "unknown")).FullName & "/")
-        Registry.SetValue(ConfigKey, "BackUpeMailPath", Directory.CreateDirectory(Path.Combine(WorkingFolder, "backup")).FullName & "/")
-        Registry.SetValue(ConfigKey.Replace("Configuration", "email"), "emailErrorFolder", Directory.CreateDirectory(Path.Combine(WorkingFolder, "mailerror")).FullName & "/")
-        Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Auto Import - Folder\Engine", "CheckStartOK", "1")
+        Execute(Path.Combine(WorkingFolder, "Statistics.mdb"), File.ReadAllText(DataFile("Statistics.sql")))
+        Environment.SetEnvironmentVariable("ACDB_BATCHES", Folder("batches"))
+        SetValues(ConfigKey, "WorkingFolder=" & WorkingFolder, "LoggingToFile=1", "ConvertFiles=1",
+                  "e-MailSyncTime=60000", "SaveUnknownAttachment=1", "CreateIndexFile=1", "BackUpeMailOnDisk=1", "BackUpeMailDeleteAfter=30", "DelChar=_",
+                  "OutgoingSMTPsrv=127.0.0.1", "OutgoingSMTPport=" & SmtpPort, "OutgoingSMTPencryption=None", "OutgoingSMTPfromAddress=import@localhost",
+                  "EnableAutoReply=1", "AutoReplySuccess=1", "AutoReplyFailure=1", "AuthenticationYESNO=0",
+                  "GraphAuthorityFormat=https://127.0.0.1:9/{0}", "GraphBaseUrl=http://127.0.0.1:9/v1.0", "GraphScope=https://graph.microsoft.com/.default",
+                  "SaveUnknownAttachmentPath=" & Folder("unknown"), "BackUpeMailPath=" & Folder("backup"),
+                  "SyncTime=60000", "UnsupportedFilePath=" & Folder("unsupported"), "Back-Upfolder=" & Folder("import-backup"), "BackUpYesNo=1", "Statistics=1",
+                  "BatchNaming={Batch profilename}", "unZIPenabled=1", "CheckSecuredPDF=1", "CheckSecPDFmoveORbreak=Break", "CheckColorPDF=1",
+                  "CheckColPDFconvertORmove=Convert", "BWThreshold=50", "IndexFileExtension=csv", "IndexFileDelimiter=;")
+        SetValues(ConfigKey & "\BatchQueue", "WatchFolder=" & Folder("watch"), "ErrorFolder=" & Folder("error"), "DeleteWatchFile=0",
+                  "OutgoingSMTPsrv=127.0.0.1", "OutgoingSMTPport=" & SmtpPort, "OutgoingSMTPencryption=None", "OutgoingSMTPfromAddress=backend@localhost")
+        SetValues(ConfigKey & "\Folder", "SendemailToONOFF=1", "SendemailToAddress=admin@example.com", "StartaProgramONOFF=0", "WriteToEventViewerONOFF=1", "FreqTime=0")
+        SetValues(ConfigKey.Replace("Configuration", "email"), "emailErrorFolder=" & Folder("mailerror"))
+        SetValues("HKEY_LOCAL_MACHINE\SOFTWARE\Auto Import - Folder\Engine", "CheckStartOK=1")
         ' The files that the parts' WorkingFolder holds (tools, mail bodies, templates).
         For Each shipped As String In Directory.GetFiles(DataFile("WorkingFolder"), "*", SearchOption.AllDirectories)
             Dim target As String = Path.Combine(WorkingFolder, shipped.Substring(DataFile("WorkingFolder").Length + 1))
             Directory.CreateDirectory(Path.GetDirectoryName(target))
             File.Copy(shipped, target)
         Next
-        Diagnostics.Process.Start("chmod", "+x """ & WorkingFolder & """/wkhtmltopdf.exe").WaitForExit()
+        Diagnostics.Process.Start("chmod", "+x """ & WorkingFolder & """/wkhtmltopdf.exe """ & WorkingFolder & """/gswin32c.exe").WaitForExit()
     End Sub
+
+    Private Sub SetValues(ByVal key As String, ParamArray settings() As String)
+        For Each setting As String In settings
+            Registry.SetValue(key, setting.Substring(0, setting.IndexOf("="c)), setting.Substring(setting.IndexOf("="c) + 1))
+        Next
+    End Sub
+
+    ''' <summary>A folder of the WorkingFolder, as a folder setting: ending with a separator.</summary>
+    Private Function Folder(ByVal name As String) As String
+        Return Directory.CreateDirectory(Path.Combine(WorkingFolder, name)).FullName & "/"
+    End Function
 
     ''' <summary>The servers that tests/run.sh starts on 127.0.0.1 (servers.sh): SMTP delivers into Servers/smtp, POP3 and IMAP serve Servers/mailboxes.</summary>
     Public ReadOnly Servers As String = Environment.GetEnvironmentVariable("SERVERS")

@@ -221,7 +221,7 @@ Public Class GraphTests
         Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "UPDATE eMail SET Enabled = 1 WHERE ProfileName = 'graph'")
         eMailTests.Deliver(Path.Combine(Servers, "mailboxes", "pop3", "new"), "after.graph@example.com", "After Graph", "invoice-a.pdf")
         Dim log As String = Path.Combine(WorkingFolder, "Logs", $"{Now.Year}-{Now.Month}-{Now.Day}-email.log")
-        Dim logged As Integer = File.ReadAllLines(log).Length
+        Dim logged As Integer = If(File.Exists(log), File.ReadAllLines(log).Length, 0)
 
         eMailTests.RunDownload()
 

@@ -111,8 +111,9 @@ namespace ACDB
         internal BatchClass(string file)
         {
             this.file = file;
-            fields = File.ReadAllLines(file).Where(l => l.Contains("="))
-                .ToDictionary(l => l.Substring(0, l.IndexOf('=')), l => l.Substring(l.IndexOf('=') + 1));
+            fields = new Dictionary<string, string>();
+            foreach (var line in File.ReadAllLines(file).Where(l => l.Contains("=")))
+                fields[line.Substring(0, line.IndexOf('='))] = line.Substring(line.IndexOf('=') + 1);
         }
 
         private string Field(string name)
