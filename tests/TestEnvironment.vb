@@ -64,6 +64,14 @@ Public Module TestEnvironment
         Return Directory.GetFiles(Path.Combine(SmtpMaildir, "new")).Select(Function(f) File.ReadAllText(f)).Where(Function(m) m.Contains("X-RcptTo: " & address)).ToArray()
     End Function
 
+    ''' <summary>The text of one page, by poppler's pdftotext.</summary>
+    Public Function PageText(ByVal pdf As String, ByVal page As Integer) As String
+        Dim info As New Diagnostics.ProcessStartInfo("pdftotext", $"-f {page} -l {page} ""{pdf}"" -") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p As Diagnostics.Process = Diagnostics.Process.Start(info)
+            Return p.StandardOutput.ReadToEnd()
+        End Using
+    End Function
+
     ''' <summary>Waits up to a minute for a condition, checking every half second.</summary>
     Public Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
         Dim deadline As DateTime = Now.AddMinutes(1)

@@ -48,14 +48,6 @@ Public Class eMailTests
         Return New iTextSharp.text.pdf.PdfReader(pdf).NumberOfPages
     End Function
 
-    ''' <summary>The text of one page, by poppler's pdftotext.</summary>
-    Private Shared Function PageText(ByVal pdf As String, ByVal page As Integer) As String
-        Dim info As New Diagnostics.ProcessStartInfo("pdftotext", $"-f {page} -l {page} ""{pdf}"" -") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using p As Diagnostics.Process = Diagnostics.Process.Start(info)
-            Return p.StandardOutput.ReadToEnd()
-        End Using
-    End Function
-
     <Fact>
     Public Sub Pop3_SavesTheAttachmentsOfTheFileType_AndDeletesTheMails()
         Dim import As String = AddProfile("pop3", "POP3", Environment.GetEnvironmentVariable("POP3_PORT"), "PDF,TIF", "Attachments only")
