@@ -66,106 +66,91 @@ Namespace Microsoft.Graph
         End Sub
     End Class
 
-    Public Class UserRequestBuilder
-        Private ReadOnly client As GraphServiceClient
-        Private ReadOnly path As String
+    ''' <summary>A request builder: the client and the path of its resource.</summary>
+    Public MustInherit Class RequestBuilderBase
+        Friend ReadOnly Client As GraphServiceClient
+        Friend Path As String
 
         Friend Sub New(ByVal client As GraphServiceClient, ByVal path As String)
-            Me.client = client
-            Me.path = path
+            Me.Client = client
+            Me.Path = path
+        End Sub
+    End Class
+
+    Public Class UserRequestBuilder
+        Inherits RequestBuilderBase
+
+        Friend Sub New(ByVal client As GraphServiceClient, ByVal path As String)
+            MyBase.New(client, path)
         End Sub
 
-        Public ReadOnly Property MailFolders As CollectionRequestBuilder(Of MailFolder)
+        Public ReadOnly Property MailFolders As CollectionRequest(Of MailFolder)
             Get
-                Return New CollectionRequestBuilder(Of MailFolder)(client, path & "/mailFolders", Function(j) New MailFolder(j))
+                Return New CollectionRequest(Of MailFolder)(Client, Path & "/mailFolders", Function(j) New MailFolder(j))
             End Get
         End Property
 
-        Public ReadOnly Property Messages As CollectionRequestBuilder(Of Message)
+        Public ReadOnly Property Messages As CollectionRequest(Of Message)
             Get
-                Return New CollectionRequestBuilder(Of Message)(client, path & "/messages", Function(j) New Message(j))
+                Return New CollectionRequest(Of Message)(Client, Path & "/messages", Function(j) New Message(j))
             End Get
         End Property
 
         Public ReadOnly Property Messages(ByVal id As String) As MessageRequestBuilder
             Get
-                Return New MessageRequestBuilder(client, path & "/messages/" & Uri.EscapeDataString(id))
+                Return New MessageRequestBuilder(Client, Path & "/messages/" & Uri.EscapeDataString(id))
             End Get
         End Property
     End Class
 
+    ''' <summary>One message: its attachments, and the request that updates it.</summary>
     Public Class MessageRequestBuilder
-        Private ReadOnly client As GraphServiceClient
-        Private ReadOnly path As String
+        Inherits RequestBuilderBase
 
         Friend Sub New(ByVal client As GraphServiceClient, ByVal path As String)
-            Me.client = client
-            Me.path = path
+            MyBase.New(client, path)
         End Sub
 
-        Public ReadOnly Property Attachments As CollectionRequestBuilder(Of Attachment)
+        Public ReadOnly Property Attachments As CollectionRequest(Of Attachment)
             Get
-                Return New CollectionRequestBuilder(Of Attachment)(client, path & "/attachments", AddressOf Attachment.FromJson)
+                Return New CollectionRequest(Of Attachment)(Client, Path & "/attachments", AddressOf Attachment.FromJson)
             End Get
         End Property
 
-        Public Function Request() As MessageRequest
-            Return New MessageRequest(client, path)
+        Public Function Request() As MessageRequestBuilder
+            Return Me
         End Function
-    End Class
-
-    Public Class MessageRequest
-        Private ReadOnly client As GraphServiceClient
-        Private ReadOnly path As String
-
-        Friend Sub New(ByVal client As GraphServiceClient, ByVal path As String)
-            Me.client = client
-            Me.path = path
-        End Sub
 
         ''' <summary>Sends the properties that are set (here: isRead) as a PATCH.</summary>
         Public Async Function UpdateAsync(ByVal message As Message) As Task(Of Message)
             Dim body As New JObject()
             If message.IsRead.HasValue Then body("isRead") = message.IsRead.Value
-            Return New Message(Await client.SendAsync(New HttpMethod("PATCH"), path, body))
+            Return New Message(Await Client.SendAsync(New HttpMethod("PATCH"), Path, body))
         End Function
     End Class
 
-    Public Class CollectionRequestBuilder(Of T)
-        Private ReadOnly client As GraphServiceClient
-        Private ReadOnly path As String
+    ''' <summary>A collection of a resource; Request() gives the request itself.</summary>
+    Public Class CollectionRequest(Of T)
+        Inherits RequestBuilderBase
         Private ReadOnly create As Func(Of JObject, T)
 
         Friend Sub New(ByVal client As GraphServiceClient, ByVal path As String, ByVal create As Func(Of JObject, T))
-            Me.client = client
-            Me.path = path
+            MyBase.New(client, path)
             Me.create = create
         End Sub
 
         Public Function Request() As CollectionRequest(Of T)
-            Return New CollectionRequest(Of T)(client, path, create)
+            Return Me
         End Function
-    End Class
-
-    Public Class CollectionRequest(Of T)
-        Private ReadOnly client As GraphServiceClient
-        Private path As String
-        Private ReadOnly create As Func(Of JObject, T)
-
-        Friend Sub New(ByVal client As GraphServiceClient, ByVal path As String, ByVal create As Func(Of JObject, T))
-            Me.client = client
-            Me.path = path
-            Me.create = create
-        End Sub
 
         Public Function Top(ByVal value As Integer) As CollectionRequest(Of T)
-            path &= "?$top=" & value
+            Path &= "?$top=" & value
             Return Me
         End Function
 
         Public Async Function GetAsync() As Task(Of CollectionPage(Of T))
             Dim page As New CollectionPage(Of T)()
-            page.AddRange((Await client.SendAsync(HttpMethod.Get, path))("value").Cast(Of JObject)().Select(create))
+            page.AddRange((Await Client.SendAsync(HttpMethod.Get, Path))("value").Cast(Of JObject)().Select(create))
             Return page
         End Function
     End Class
