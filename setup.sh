@@ -7,6 +7,6 @@ packages="mono-complete mono-4.0-service libgdiplus mono-csharp-shell sqlite3 po
 missing=$(for p in $packages; do dpkg -s "$p" >/dev/null 2>&1 || echo "$p"; done)
 if [ -n "$missing" ]; then
   apt-get update -qq
-  DEBIAN_FRONTEND=noninteractive apt-get install -y -qq --no-install-recommends $missing
+  DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $missing
 fi
 dotnet restore Backend.slnx
