@@ -64,12 +64,15 @@ Public Class eMailTests
     End Sub
 
     <Fact>
-    Public Sub Imap_MergesTheBodyWithTheAttachments_AndMovesTheUnseenMails()
+    Public Sub Imap_MergesTheBodyWithTheAttachments_MovesTheUnseenMails_AndDeletesOldBackups()
         Dim import As String = AddProfile("imap", "IMAP", Environment.GetEnvironmentVariable("IMAP_PORT"), "PDF,TIF", "email and attachments in one file (email last page)", "Unseen", "Processed")
         Deliver(Mailbox("imap", "new"), "carol@example.com", "Invoice and scan", "invoice-a.pdf", "scan.tif")
         For Each part As String In {"cur", "new", "tmp"}
             Directory.CreateDirectory(Mailbox("imap", ".Processed", part))
         Next
+        Dim oldBackup As String = Mailbox("imap", ".Processed", "cur", "old-backup:2,S")
+        File.WriteAllText(oldBackup, "From: old@example.com" & vbCrLf & "Subject: Old backup" & vbCrLf & "Date: " & Now.AddDays(-10).ToString("r") & vbCrLf & vbCrLf & "Old" & vbCrLf)
+        Global.eMailService.Globals.DelBackupFilesDateTime = Nothing
         Dim seen As String = Deliver(Mailbox("imap", "cur"), "dave@example.com", "Already seen", "invoice-b.pdf")
         File.Move(seen, seen & ":2,S")
 
@@ -79,6 +82,7 @@ Public Class eMailTests
         Assert.Equal(3, Pages(merged))
         Assert.Contains("Invoice and scan body text", PageText(merged, 3))
         Assert.Single(Directory.GetFiles(Mailbox("imap", ".Processed", "cur")))
+        Assert.False(File.Exists(oldBackup))
         Assert.Single(Directory.GetFiles(Mailbox("imap", "cur")))
     End Sub
 
