@@ -64,11 +64,12 @@ Public Class AutoImportTests
     End Sub
 
     <Fact>
-    Public Sub SecuredAndColourPdfs_GoToTheErrorFolder_WhenSetToMove()
+    Public Sub SecuredAndColourPdfs_GoToTheErrorFolder_WhenSetToMove_BatchNamedAfterTheLastFolder()
         Dim id As String = Guid.NewGuid().ToString("N").Substring(0, 6)
-        AddProfile("Move" & id, True, "1 File/Document", "secured.pdf", "colour.pdf", "invoice-a.pdf")
+        Dim folder As String = AddProfile("Move" & id, True, "1 File/Document", "secured.pdf", "colour.pdf", "invoice-a.pdf")
         Global.AutoImport.Globals.CheckSecPDFmoveORbreak = "Move"
         Global.AutoImport.Globals.CheckColPDFconvertORmove = "Move"
+        Global.AutoImport.Globals.BatchNaming = "{Last folder in importpath}"
         Try
             Using service As New Global.AutoImport.AutoImport()
                 service.StartImport()
@@ -76,9 +77,10 @@ Public Class AutoImportTests
         Finally
             Global.AutoImport.Globals.CheckSecPDFmoveORbreak = "Break"
             Global.AutoImport.Globals.CheckColPDFconvertORmove = "Convert"
+            Global.AutoImport.Globals.BatchNaming = "{Batch profilename}"
         End Try
 
-        Assert.Single(Text.RegularExpressions.Regex.Matches(String.Join(vbLf, Assert.Single(Batches("Move" & id))), "Document=.*invoice-a.pdf"))
+        Assert.Single(Text.RegularExpressions.Regex.Matches(String.Join(vbLf, Assert.Single(Batches(Path.GetFileName(folder.TrimEnd("/"c))))), "Document=.*invoice-a.pdf"))
         Assert.Equal(2, Directory.GetFiles(Path.Combine(WorkingFolder, "unsupported", "Move" & id)).Length)
     End Sub
 End Class

@@ -40,6 +40,7 @@ Public Class BatchCheckTests
         Assert.True(RunServiceUntil(Function() MailsTo(address).Length = 1))
 
         Dim attachment As String = Text.Encoding.UTF8.GetString(System.Convert.FromBase64String(Regex.Match(MailsTo(address)(0), "filename=BatchList.txt\r?\n[^\r\n]*\r?\n\r?\n([A-Za-z0-9+/=\r\n]+)").Groups(1).Value))
+        Assert.Contains("Save this file as BatchDelete.txt", MailsTo(address)(0))
         Assert.Contains($"List-{id}-a{vbTab}Invoices{vbTab}2026-12-16{vbTab}Quality Control{vbTab}Ready{vbTab}1-1{vbTab}5", attachment)
         Assert.Contains($"List-{id}-b{vbTab}Invoices{vbTab}2026-12-16{vbTab}Validation{vbTab}Error{vbTab}1-1{vbTab}5", attachment)
         Assert.False(File.Exists(Path.Combine(watchFolder, "BatchList.txt")))

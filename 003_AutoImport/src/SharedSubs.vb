@@ -30,13 +30,14 @@ Module SharedSubs
 
     Function LastFolderInPath(PathString As String)
         Dim CharPlaceATbsl As Integer
-        ' Examples: "C:\In\Prof\" and "C:\In\Prof" both give "Prof". A path with no backslash is
-        ' returned whole. An empty string throws.
-        If PathString.Substring(PathString.Length - 1) = "\" Then
-            CharPlaceATbsl = InStrRev(PathString.Remove(PathString.Length - 1, 1), "\")
+        ' Looks for the separator of the system it runs on. Examples: "C:\In\Prof\" and "C:\In\Prof"
+        ' both give "Prof" (on Unix "/in/Prof/"). A path with no separator is returned whole. An empty
+        ' string throws.
+        If PathString.Substring(PathString.Length - 1) = IO.Path.DirectorySeparatorChar Then
+            CharPlaceATbsl = InStrRev(PathString.Remove(PathString.Length - 1, 1), IO.Path.DirectorySeparatorChar)
             Return Mid(PathString.Remove(PathString.Length - 1, 1), CharPlaceATbsl + 1)
         Else
-            CharPlaceATbsl = InStrRev(PathString.Remove(PathString.Length - 1, 1), "\")
+            CharPlaceATbsl = InStrRev(PathString.Remove(PathString.Length - 1, 1), IO.Path.DirectorySeparatorChar)
             Return Mid(PathString, CharPlaceATbsl + 1)
         End If
     End Function

@@ -239,7 +239,7 @@ Public Class BatchCheck
             builder.From.Add(New Limilabs.Mail.Headers.MailBox(OutgoingSMTPfromAddress, OutgoingSMTPfromAddress))
             builder.To.Add(New Limilabs.Mail.Headers.MailBox(BatchListMail, BatchListMail))
             builder.Subject = "BatchList from Kofax"
-            builder.Text = "Save this file as DeleteBatch.txt in the watched folder, and include all batches that you want to delete from Kofax"
+            builder.Text = "Save this file as BatchDelete.txt in the watched folder, and include all batches that you want to delete from Kofax"
             With builder.AddAttachment(WorkingFolder & "\TMP\BatchList.txt")
                 .ContentType = Limilabs.Mail.Headers.ContentType.TextPlain
             End With

@@ -139,6 +139,8 @@ namespace ACDB
         public void BatchDelete()
         {
             File.Delete(file);
+            if (Directory.Exists(file + ".files"))
+                Directory.Delete(file + ".files", true);
         }
     }
 }
