@@ -80,8 +80,7 @@ Public Class BatchCheckTests
     <Fact>
     Public Sub OnStart_WithAWatchFolderThatCannotBeWritten_StopsTheService()
         Dim registryPath As String = NewFolder("registry")
-        Dim root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."))
-        RunWithRegistry(registryPath, "bash", $"""{root}/settings.sh"" ""Configuration\BatchQueue"" WatchFolder=/nonexistent/watch/")
+        WriteSettings(registryPath, "Configuration\BatchQueue", "WatchFolder=/nonexistent/watch/")
         Dim lockFile As String = Path.Combine(registryPath, "batchcheck.lock")
 
         RunWithRegistry(registryPath, "mono-service", $"-l:{lockFile} -d:{AppDomain.CurrentDomain.BaseDirectory} BatchCheck.exe")
@@ -89,14 +88,5 @@ Public Class BatchCheckTests
         Assert.True(WaitFor(Function() File.Exists(lockFile) AndAlso File.ReadAllText(lockFile).Trim() <> ""))
         Dim pid As String = File.ReadAllText(lockFile).Trim()
         Assert.True(WaitFor(Function() Not Directory.Exists("/proc/" & pid)))
-    End Sub
-
-    Private Shared Sub RunWithRegistry(ByVal registryPath As String, ByVal program As String, ByVal arguments As String)
-        Dim info As New Diagnostics.ProcessStartInfo(program, arguments) With {.UseShellExecute = False}
-        info.EnvironmentVariables("MONO_REGISTRY_PATH") = registryPath
-        Using p As Diagnostics.Process = Diagnostics.Process.Start(info)
-            p.WaitForExit()
-            Assert.Equal(0, p.ExitCode)
-        End Using
     End Sub
 End Class

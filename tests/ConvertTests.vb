@@ -13,35 +13,45 @@ Public Class ConvertTests
         End Sub
     End Class
 
-    Private Shared Function AddBatchFolder(ByVal enabled As Boolean, ParamArray files() As String) As String
+    Private Shared Function AddBatchFolder(ByVal database As String, ByVal enabled As Boolean, ParamArray files() As String) As String
         Dim folder As String = NewFolder("batch")
         For Each name As String In files
             Dim target As String = Path.Combine(folder, name)
             Directory.CreateDirectory(Path.GetDirectoryName(target))
             File.Copy(DataFile(Path.GetFileName(name)), target)
         Next
-        Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "INSERT INTO Batch1 (Path, Enabled) VALUES (?, ?)", folder, enabled)
+        Execute(database, "INSERT INTO Batch1 (Path, Enabled) VALUES (?, ?)", folder, enabled)
         Return folder
     End Function
 
     <Fact>
-    Public Sub StartConvert_TurnsOfficeFilesOfEnabledRowsIntoPdf()
-        Dim first As String = AddBatchFolder(True, "letter.docx", Path.Combine("sub", "sheet.xlsx"))
-        Dim second As String = AddBatchFolder(True, "slides.pptx")
-        Dim disabled As String = AddBatchFolder(False, "letter.docx")
+    Public Sub ConvertReadyWrittenByAnotherProgram_TurnsOfficeFilesOfEnabledRowsIntoPdf()
+        ' The service runs in its own process, with a registry and a WorkingFolder of its own.
+        Dim service As String = NewFolder("convert-service")
+        Dim log As String = Directory.CreateDirectory(Path.Combine(service, "Logs")).FullName
+        Execute(Path.Combine(service, "Batch.mdb"), File.ReadAllText(DataFile("Batch.sql")))
+        Dim first As String = AddBatchFolder(Path.Combine(service, "Batch.mdb"), True, "letter.docx", Path.Combine("sub", "sheet.xlsx"))
+        Dim second As String = AddBatchFolder(Path.Combine(service, "Batch.mdb"), True, "slides.pptx")
+        Dim disabled As String = AddBatchFolder(Path.Combine(service, "Batch.mdb"), False, "letter.docx")
+        Dim registryPath As String = Path.Combine(service, "registry")
+        WriteSettings(registryPath, "Configuration", "WorkingFolder=" & service, "LoggingToFile=1", "ConvertFiles=1")
+        Dim lockFile As String = Path.Combine(service, "convert.lock")
+        Dim logged As Func(Of String, Boolean) = Function(text) Directory.GetFiles(log).Any(Function(f) File.ReadAllText(f).Contains(text))
 
-        Using service As New StartableConvert()
-            service.Start()
-            service.Timer1.Stop()
-            Registry.SetValue(ConfigKey, "ConvertReady", "1")
-            service.StartConvert()
-        End Using
+        RunWithRegistry(registryPath, "mono-service", $"-l:{lockFile} -d:{AppDomain.CurrentDomain.BaseDirectory} Convert.exe")
+        Try
+            ' OnStart sets ConvertReady to "0"; the other program's "1" comes after it.
+            Assert.True(WaitFor(Function() logged("ConverFiles is 1")))
+            WriteSettings(registryPath, "Configuration", "ConvertReady=1")
+            Assert.True(WaitFor(Function() logged("Close connection to DB")))
+        Finally
+            Diagnostics.Process.Start("kill", File.ReadAllText(lockFile)).WaitForExit()
+        End Try
 
         Assert.Equal({"letter.pdf", Path.Combine("sub", "sheet.pdf")}, Directory.GetFiles(first, "*", SearchOption.AllDirectories).Select(Function(f) f.Substring(first.Length + 1)).OrderBy(Function(f) f))
         Assert.Equal({Path.Combine(second, "slides.pdf")}, Directory.GetFiles(second))
-        Assert.StartsWith("%PDF", File.ReadAllText(Path.Combine(first, "letter.pdf")))
+        Assert.Contains("Convert test Word document", PageText(Path.Combine(first, "letter.pdf"), 1))
         Assert.Equal({Path.Combine(disabled, "letter.docx")}, Directory.GetFiles(disabled))
-        Assert.Equal("0", Registry.GetValue(ConfigKey, "ConvertReady", Nothing))
     End Sub
 
     <Fact>

@@ -98,6 +98,22 @@ Public Module TestEnvironment
         End Using
     End Sub
 
+    ''' <summary>Runs a program with a registry of its own (MONO_REGISTRY_PATH), as another process.</summary>
+    Public Sub RunWithRegistry(ByVal registryPath As String, ByVal program As String, ByVal arguments As String)
+        Dim info As New Diagnostics.ProcessStartInfo(program, arguments) With {.UseShellExecute = False}
+        info.EnvironmentVariables("MONO_REGISTRY_PATH") = registryPath
+        Using p As Diagnostics.Process = Diagnostics.Process.Start(info)
+            p.WaitForExit()
+            Assert.Equal(0, p.ExitCode)
+        End Using
+    End Sub
+
+    ''' <summary>Writes settings with settings.sh into a registry of its own, as another program does.</summary>
+    Public Sub WriteSettings(ByVal registryPath As String, ByVal subkey As String, ParamArray settings() As String)
+        Dim root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."))
+        RunWithRegistry(registryPath, "bash", $"""{root}/settings.sh"" ""{subkey}"" """ & String.Join(""" """, settings) & """")
+    End Sub
+
     ''' <summary>A new empty folder under the WorkingFolder.</summary>
     Public Function NewFolder(ByVal name As String) As String
         Dim folder As String = Path.Combine(WorkingFolder, name & "-" & Guid.NewGuid().ToString("N").Substring(0, 6))
