@@ -24,7 +24,7 @@ Public Module TestEnvironment
                   "e-MailSyncTime=60000", "SaveUnknownAttachment=1", "CreateIndexFile=1", "BackUpeMailOnDisk=1", "BackUpeMailDeleteAfter=30", "DelChar=_",
                   "OutgoingSMTPsrv=127.0.0.1", "OutgoingSMTPport=" & SmtpPort, "OutgoingSMTPencryption=None", "OutgoingSMTPfromAddress=import@localhost",
                   "EnableAutoReply=1", "AutoReplySuccess=1", "AutoReplyFailure=1", "AuthenticationYESNO=0",
-                  "GraphAuthorityFormat=https://127.0.0.1:9/{0}", "GraphBaseUrl=http://127.0.0.1:9/v1.0", "GraphScope=https://graph.microsoft.com/.default",
+                  "GraphAuthorityFormat=https://127.0.0.1:9/{0}", "GraphBaseUrl=http://127.0.0.1:" & Environment.GetEnvironmentVariable("GRAPH_PORT") & "/v1.0", "GraphScope=https://graph.microsoft.com/.default",
                   "SaveUnknownAttachmentPath=" & Folder("unknown"), "BackUpeMailPath=" & Folder("backup"),
                   "SyncTime=60000", "UnsupportedFilePath=" & Folder("unsupported"), "Back-Upfolder=" & Folder("import-backup"), "BackUpYesNo=1", "Statistics=1",
                   "BatchNaming={Batch profilename}", "unZIPenabled=1", "CheckSecuredPDF=1", "CheckSecPDFmoveORbreak=Break", "CheckColorPDF=1",
@@ -54,7 +54,7 @@ Public Module TestEnvironment
         Return Directory.CreateDirectory(Path.Combine(WorkingFolder, name)).FullName & "/"
     End Function
 
-    ''' <summary>The servers that tests/run.sh starts on 127.0.0.1 (servers.sh): SMTP delivers into Servers/smtp, POP3 and IMAP serve Servers/mailboxes.</summary>
+    ''' <summary>The servers that tests/run.sh starts on 127.0.0.1 (servers.sh): SMTP delivers into Servers/smtp, POP3, IMAP and Graph serve Servers/mailboxes.</summary>
     Public ReadOnly Servers As String = Environment.GetEnvironmentVariable("SERVERS")
     Public ReadOnly SmtpPort As String = Environment.GetEnvironmentVariable("SMTP_PORT")
     Public ReadOnly SmtpMaildir As String = Path.Combine(Servers, "smtp")

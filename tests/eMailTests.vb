@@ -25,11 +25,11 @@ Public Class eMailTests
     End Function
 
     ''' <summary>Makes the profile the only enabled row of the eMail table; returns its import folder.</summary>
-    Public Shared Function AddProfile(ByVal name As String, ByVal type As String, ByVal port As String, ByVal fileType As String, ByVal downloadOption As String, Optional ByVal filter As String = "All", Optional ByVal moveBox As String = "") As String
+    Public Shared Function AddProfile(ByVal name As String, ByVal type As String, ByVal port As String, ByVal fileType As String, ByVal downloadOption As String, Optional ByVal filter As String = "All", Optional ByVal moveBox As String = "", Optional ByVal sharedMailbox As String = "") As String
         Dim importFolder As String = NewFolder("import-" & name) & "/"
         Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "UPDATE eMail SET Enabled = 0")
-        Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "INSERT INTO eMail (ProfileName, Enabled, SRVtype, MailServer, Port, SSL, UserName, Password, UseSharedMailbox, SharedMailboxEmail, InboxFolder, Filter, DelMove, DeleteMoveBox, DelOldBackupFiles, DelOldBackupDays, FilePath, FileType, DownloadOption) VALUES (?, 1, ?, '127.0.0.1', ?, 0, ?, ?, 0, '', 'INBOX', ?, ?, ?, ?, 2, ?, ?, ?)",
-                name, type, port, name, name, filter, moveBox <> "", moveBox, moveBox <> "", importFolder, fileType, downloadOption)
+        Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "INSERT INTO eMail (ProfileName, Enabled, SRVtype, MailServer, Port, SSL, UserName, Password, UseSharedMailbox, SharedMailboxEmail, InboxFolder, Filter, DelMove, DeleteMoveBox, DelOldBackupFiles, DelOldBackupDays, FilePath, FileType, DownloadOption) VALUES (?, 1, ?, '127.0.0.1', ?, 0, ?, ?, 0, ?, 'INBOX', ?, ?, ?, ?, 2, ?, ?, ?)",
+                name, type, port, name, name, sharedMailbox, filter, moveBox <> "", moveBox, moveBox <> "", importFolder, fileType, downloadOption)
         Return importFolder
     End Function
 
@@ -211,15 +211,36 @@ Public Class GraphTests
     End Sub
 
     <Fact>
-    Public Sub AFailingGraphDownload_IsLogged_AndTheNextProfileIsFetched()
+    Public Sub Graph_SavesTheAttachmentsOfTheFileType_MarksTheMailsRead_AndReplies()
+        Dim import As String = eMailTests.AddProfile("graph-mail", "Graph", "0", "PDF,TIF", "Attachments only", sharedMailbox:="graph")
+        Dim inbox As String = Path.Combine(Servers, "mailboxes", "graph")
+        eMailTests.Deliver(Path.Combine(inbox, "new"), "graph.files@example.com", "Graph invoices", "invoice-a.pdf", "invoice-b.pdf", "tool.exe")
+        eMailTests.Deliver(Path.Combine(inbox, "new"), "graph.scan@example.com", "", "scan.tif")
+
+        eMailTests.RunDownload()
+
+        Assert.Equal({"invoice-a.pdf", "invoice-a.txt", "invoice-b.pdf", "invoice-b.txt", "scan.tif", "scan.txt"}, Directory.GetFiles(import).Select(Function(f) System.Text.RegularExpressions.Regex.Replace(Path.GetFileName(f), "^\d{1,2}[0-9a-f]{5}", "")).OrderBy(Function(f) f))
+        Assert.EndsWith("tool.exe", Assert.Single(Directory.GetFiles(Path.Combine(WorkingFolder, "unknown", "graph-mail"))))
+        Assert.Empty(Directory.GetFiles(Path.Combine(inbox, "new")))
+        Assert.All(Directory.GetFiles(Path.Combine(inbox, "cur")), Sub(f) Assert.EndsWith(":2,S", f))
+        Assert.Contains("<tr><td>tool.exe</td><td>Wrong filetype, file is not imported</td></tr>", Assert.Single(MailsTo("graph.files@example.com")))
+        Assert.Contains("Subject: Re: Nothing", Assert.Single(MailsTo("graph.scan@example.com")))
+    End Sub
+
+    <Fact>
+    Public Sub AnUnreachableGraphServer_IsLogged_AndTheNextProfileIsFetched()
         eMailTests.AddProfile("graph", "Graph", "0", "PDF", "Attachments only")
         Dim import As String = eMailTests.AddProfile("pop3", "POP3", Environment.GetEnvironmentVariable("POP3_PORT"), "PDF", "Attachments only")
         Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "UPDATE eMail SET Enabled = 1 WHERE ProfileName = 'graph'")
         eMailTests.Deliver(Path.Combine(Servers, "mailboxes", "pop3", "new"), "after.graph@example.com", "After Graph", "invoice-a.pdf")
         Dim log As String = Path.Combine(WorkingFolder, "Logs", $"{Now.Year}-{Now.Month}-{Now.Day}-email.log")
         Dim logged As Integer = If(File.Exists(log), File.ReadAllLines(log).Length, 0)
-
-        eMailTests.RunDownload()
+        Global.eMailService.Globals.GraphBaseUrl = "http://127.0.0.1:9/v1.0"
+        Try
+            eMailTests.RunDownload()
+        Finally
+            Global.eMailService.Globals.GraphBaseUrl = Registry.GetValue(ConfigKey, "GraphBaseUrl", Nothing)
+        End Try
 
         Dim graphPart As String() = File.ReadAllLines(log).Skip(logged).SkipWhile(Function(l) Not l.EndsWith("email type is Graph")).TakeWhile(Function(l) Not l.EndsWith("email type is POP3")).ToArray()
         Assert.NotEmpty(graphPart)
