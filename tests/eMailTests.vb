@@ -228,6 +228,19 @@ Public Class GraphTests
     End Sub
 
     <Fact>
+    Public Sub Graph_MergesTheBodyPdfFirst_WithTheAttachments()
+        Dim import As String = eMailTests.AddProfile("graph-body", "Graph", "0", "PDF,TIF", "email and attachments in one file (email first page)", sharedMailbox:="graphbody")
+        eMailTests.Deliver(Path.Combine(Servers, "mailboxes", "graphbody", "new"), "graph.body@example.com", "Graph body", "invoice-a.pdf", "scan.tif")
+
+        eMailTests.RunDownload()
+
+        Dim merged As String = Assert.Single(Directory.GetFiles(import, "*Merged.pdf"))
+        Assert.Equal(3, New iTextSharp.text.pdf.PdfReader(merged).NumberOfPages)
+        Assert.Contains("Graph body body text", PageText(merged, 1))
+        Assert.False(Directory.Exists(import & "TMP"))
+    End Sub
+
+    <Fact>
     Public Sub AnUnreachableGraphServer_IsLogged_AndTheNextProfileIsFetched()
         eMailTests.AddProfile("graph", "Graph", "0", "PDF", "Attachments only")
         Dim import As String = eMailTests.AddProfile("pop3", "POP3", Environment.GetEnvironmentVariable("POP3_PORT"), "PDF", "Attachments only")

@@ -106,6 +106,7 @@ Public Class Graph
 
         ' Only the first page of at most 100 messages is handled in one call.
         For Each ReceivedMail As Message In messages
+            MailUID = Left(ReceivedMail.Id.ToString, 10)
             AttachmentPathList.Clear()
             ' A missing subject gets the text "Nothing" so the log and the reply always have a
             ' value.
@@ -209,6 +210,15 @@ Public Class Graph
             If DownloadOption = "" Or DownloadOption = "Attachments only" Then
                 WriteToLogFile("Downloadoption = " & DownloadOption)
             Else
+                ' The body PDF is made in TMP from the body text, as EML2pdf does for the other types.
+                Try
+                    My.Computer.FileSystem.CreateDirectory(eMailAttachmentPath & "TMP")
+                    My.Computer.FileSystem.WriteAllText(eMailAttachmentPath & "TMP\" & MailUID & "_BODY.htm", OutgoingSMTPbody, False)
+                    WriteToLogFile("Create temp PDF: " & eMailAttachmentPath & "TMP\" & MailUID & "_BODY.pdf")
+                    Codaxy.WkHtmlToPdf.PdfConvert.ConvertHtmlToPdf(eMailAttachmentPath & "TMP\" & MailUID & "_BODY.htm", eMailAttachmentPath & "TMP\" & MailUID & "_BODY.pdf")
+                Catch ex As Exception
+                    WriteToLogFile("ERROR: " & ex.Message)
+                End Try
                 ' The body PDF goes first or last in the merge list; inserting at Count is the
                 ' same as appending.
                 If DownloadOption = "email and attachments in one file (email first page)" Then AttachmentPathList.Insert(0, eMailAttachmentPath & "TMP\" & MailUID & "_BODY.pdf")
