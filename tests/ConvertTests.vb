@@ -32,6 +32,10 @@ Public Class ConvertTests
         Execute(Path.Combine(service, "Batch.mdb"), File.ReadAllText(DataFile("Batch.sql")))
         Dim first As String = AddBatchFolder(Path.Combine(service, "Batch.mdb"), True, "letter.docx", Path.Combine("sub", "sheet.xlsx"))
         Dim second As String = AddBatchFolder(Path.Combine(service, "Batch.mdb"), True, "slides.pptx")
+        ' Files that Office cannot open stay, under their claimed name.
+        For Each damaged As String In {"damaged.docx", "damaged.xlsx"}
+            File.WriteAllBytes(Path.Combine(second, damaged), File.ReadAllBytes(DataFile("letter.docx")).Take(300).ToArray())
+        Next
         Dim disabled As String = AddBatchFolder(Path.Combine(service, "Batch.mdb"), False, "letter.docx")
         Dim registryPath As String = Path.Combine(service, "registry")
         WriteSettings(registryPath, "Configuration", "WorkingFolder=" & service, "LoggingToFile=1", "ConvertFiles=1")
@@ -49,9 +53,29 @@ Public Class ConvertTests
         End Try
 
         Assert.Equal({"letter.pdf", Path.Combine("sub", "sheet.pdf")}, Directory.GetFiles(first, "*", SearchOption.AllDirectories).Select(Function(f) f.Substring(first.Length + 1)).OrderBy(Function(f) f))
-        Assert.Equal({Path.Combine(second, "slides.pdf")}, Directory.GetFiles(second))
+        Assert.Equal({"-damaged.docx", "-damaged.xlsx", "slides.pdf"}, Directory.GetFiles(second).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
         Assert.Contains("Convert test Word document", PageText(Path.Combine(first, "letter.pdf"), 1))
         Assert.Equal({Path.Combine(disabled, "letter.docx")}, Directory.GetFiles(disabled))
+    End Sub
+
+    <Fact>
+    Public Sub TicksDuringARun_StartNoSecondRun()
+        Dim folder As String = NewFolder("convert-ticks")
+        Dim log As String = Directory.CreateDirectory(Path.Combine(folder, "Logs")).FullName
+        Execute(Path.Combine(folder, "Batch.mdb"), File.ReadAllText(DataFile("Batch.sql")))
+        AddBatchFolder(Path.Combine(folder, "Batch.mdb"), True, "letter.docx")
+        Global.Convert.Globals.WorkingFolder = folder
+        Registry.SetValue(ConfigKey, "ConvertReady", "1")
+        ' Before OnStart the timer ticks every 100 ms, while converting the letter takes seconds.
+        Dim service As New StartableConvert()
+        Try
+            Assert.True(WaitFor(Function() Registry.GetValue(ConfigKey, "ConvertReady", Nothing) = "0"))
+        Finally
+            service.Timer1.Stop()
+            Global.Convert.Globals.WorkingFolder = WorkingFolder
+        End Try
+
+        Assert.Single(File.ReadAllLines(Directory.GetFiles(log).Single()).Where(Function(line) line.EndsWith("Try open batch.mdb")))
     End Sub
 
     <Fact>

@@ -86,6 +86,8 @@ Public Class Convert
     End Sub
     Friend WithEvents Timer1 As System.Timers.Timer
 #End Region
+    ' 1 while Timer1_Elapsed runs.
+    Private Converting As Integer
 
 
     Protected Overrides Sub OnStart(ByVal args() As String)
@@ -108,16 +110,23 @@ Public Class Convert
     End Sub
 
     Private Sub Timer1_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles Timer1.Elapsed
-        ' A missing key or value returns Nothing, which compares unequal to "1" and so counts as
-        ' not ready.
-        If My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Auto Import - Folder\Configuration", "ConvertReady", Nothing) = "1" Then
+        ' A run that lasts longer than the interval is not joined by a second one: the tick that
+        ' comes meanwhile returns at once.
+        If Threading.Interlocked.Exchange(Converting, 1) = 1 Then Exit Sub
+        Try
+            ' A missing key or value returns Nothing, which compares unequal to "1" and so counts as
+            ' not ready.
+            If My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Auto Import - Folder\Configuration", "ConvertReady", Nothing) = "1" Then
 
-            WriteToLogFile("ConvertReady = 1")
-            StartConvert()
+                WriteToLogFile("ConvertReady = 1")
+                StartConvert()
 
-        Else
-            WriteToLogFile("ConvertReady = 0")
-        End If
+            Else
+                WriteToLogFile("ConvertReady = 0")
+            End If
+        Finally
+            Converting = 0
+        End Try
     End Sub
 
     ''' <summary>
@@ -161,6 +170,7 @@ Public Class Convert
 
         Catch ex As Exception
             WriteToLogFile(ex.Message)
+            If Not (cn Is Nothing) Then cn.Close()
         End Try
         ' This sits outside the Try, so the flag is reset even when opening the database or a
         ' batch fails, and nothing runs again until the value is set to "1" once more.

@@ -3,8 +3,8 @@ Imports Microsoft.Office.Core
 Imports VB = Microsoft.VisualBasic
 
 ''' <summary>
-''' Each converter starts its own Office instance for a single file, writes the PDF beside it and
-''' deletes the source. Every file name passed in must start with a one-character prefix such as
+''' Each converter starts its own Office instance for a single file, writes the PDF beside it and,
+''' once it is written, deletes the source. Every file name passed in must start with a one-character prefix such as
 ''' "-", which the PDF name drops.
 ''' </summary>
 Module ConvertFunction
@@ -26,6 +26,7 @@ Module ConvertFunction
         Dim DocStructureTags As Boolean
         Dim BitmapMissingFonts As Boolean
         Dim UseISO19005_1 As Boolean
+        Dim Exported As Boolean = False
         WriteToLogFile("Start of Convert Function")
         wrdApp = New Word.ApplicationClass()
         wrdDoc = Nothing
@@ -61,6 +62,7 @@ Module ConvertFunction
 
                 WriteToLogFile("try to export it with parameters")
                 wrdDoc.ExportAsFixedFormat(strFileWordPDF, ExportFormat, OpenAfterExport, OptimizeFor, Range, From, [To], Item, IncludeDocProps, KeepIRM, CreateBookmarks, DocStructureTags, BitmapMissingFonts, UseISO19005_1)
+                Exported = True
             End If
         Catch ex As Exception
             WriteToLogFile(ex.Message)
@@ -92,8 +94,8 @@ Module ConvertFunction
             GC.WaitForPendingFinalizers()
             Try
                 ' Deletion follows Quit and the collections so the file is no longer held open by
-                ' Word.
-                My.Computer.FileSystem.DeleteFile(WordFile)
+                ' Word. A file that was not exported stays.
+                If Exported Then My.Computer.FileSystem.DeleteFile(WordFile)
             Catch ex As Exception
                 WriteToLogFile(ex.Message)
             End Try
@@ -114,6 +116,7 @@ Module ConvertFunction
         Dim bIncludeDocProps As Boolean
         Dim bIgnorePrintAreas As Boolean
         Dim misValue As Object
+        Dim Exported As Boolean = False
         objApp = New Excel.ApplicationClass()
         objWorkbook = Nothing
         strFileWithPath = ExcelFile
@@ -138,6 +141,7 @@ Module ConvertFunction
                 ' misValue and misValue1 are passed as From and To, leaving the page range
                 ' unbounded.
                 objWorkbook.ExportAsFixedFormat(format, strFileExcelPDF, quality, bIncludeDocProps, bIgnorePrintAreas, misValue, misValue1, bOpenAfterPublish, System.Type.Missing)
+                Exported = True
             End If
         Catch ex As Exception
             WriteToLogFile(ex.Message)
@@ -163,7 +167,8 @@ Module ConvertFunction
             GC.Collect()
             GC.WaitForPendingFinalizers()
             Try
-                My.Computer.FileSystem.DeleteFile(ExcelFile)
+                ' A workbook that was not exported stays.
+                If Exported Then My.Computer.FileSystem.DeleteFile(ExcelFile)
             Catch ex As Exception
                 WriteToLogFile(ex.Message)
             End Try
@@ -174,14 +179,16 @@ Module ConvertFunction
     End Sub
 
     Public Sub ConvertPowerPoint(ByVal PowerPointFile As String)
+        Dim objPowerPoint As PowerPoint.Application = Nothing
+        Dim objPresentation As PowerPoint.Presentation = Nothing
         Try
-            Dim objPowerPoint As New PowerPoint.Application
-            Dim objPresentation As PowerPoint.Presentation
+            objPowerPoint = New PowerPoint.Application
             ' Opens read-only, not as untitled, and without a window.
             objPresentation = objPowerPoint.Presentations.Open(PowerPointFile, MsoTriState.msoTrue, MsoTriState.msoFalse, MsoTriState.msoFalse)
             objPresentation.ExportAsFixedFormat(VB.Left(My.Computer.FileSystem.GetParentPath(PowerPointFile) & "\" & Mid(My.Computer.FileSystem.GetName(PowerPointFile), 2), InStrRev(PowerPointFile, ".") - 1) & "pdf", PowerPoint.PpFixedFormatType.ppFixedFormatTypePDF, PowerPoint.PpFixedFormatIntent.ppFixedFormatIntentPrint, MsoTriState.msoFalse, PowerPoint.PpPrintHandoutOrder.ppPrintHandoutHorizontalFirst, PowerPoint.PpPrintOutputType.ppPrintOutputSlides, MsoTriState.msoFalse, Nothing, PowerPoint.PpPrintRangeType.ppPrintAll, "", False, False, False, True, True)
             objPresentation.Close()
             objPresentation = Nothing
+            objPowerPoint.Quit()
             objPowerPoint = Nothing
             GC.Collect()
             ' Reached only when open, export and close all succeed; otherwise the exception is
@@ -189,6 +196,10 @@ Module ConvertFunction
             My.Computer.FileSystem.DeleteFile(PowerPointFile)
         Catch ex As Exception
             WriteToLogFile(ex.Message)
+        Finally
+            ' After an error the presentation is closed and PowerPoint quit here.
+            If Not (objPresentation Is Nothing) Then objPresentation.Close()
+            If Not (objPowerPoint Is Nothing) Then objPowerPoint.Quit()
         End Try
     End Sub
 

@@ -136,6 +136,9 @@ Namespace Microsoft.Office.Interop.PowerPoint
 
     Public Class Application
         Public ReadOnly Presentations As New Presentations
+
+        Public Sub Quit()
+        End Sub
     End Class
 
     Public Class Presentations
