@@ -72,9 +72,28 @@ Public Class BatchCheckTests
         service.GetBatchList()
         service.SendMail()
 
-        Assert.True(File.Exists(Path.Combine(watchFolder, "BatchList.txt")))
+        Assert.False(File.Exists(Path.Combine(watchFolder, "BatchList.txt")))
         Assert.Empty(Directory.GetFiles(Path.Combine(SmtpMaildir, "new")).Where(Function(f) File.ReadAllText(f).Contains("list-" & id)))
-        File.Delete(Path.Combine(watchFolder, "BatchList.txt"))
+    End Sub
+
+    <Fact>
+    Public Sub ATickThatFails_LeavesTheServiceWorking()
+        Dim id As String = Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim batch As String = AddBatch("Fail-" & id, 1, 2)
+        ' The first ticks (every second) cannot list the watch folder.
+        Global.BatchCheck.Globals.watchfolder = "/nonexistent/watch/"
+        Dim service As New Global.BatchCheck.BatchCheck()
+        Try
+            Threading.Thread.Sleep(2500)
+            Global.BatchCheck.Globals.watchfolder = watchFolder
+            File.WriteAllText(Path.Combine(watchFolder, "BatchDelete.txt"), $"Fail-{id}{vbTab}Invoices{vbCrLf}")
+
+            Assert.True(WaitFor(Function() Not File.Exists(batch)))
+        Finally
+            Global.BatchCheck.Globals.watchfolder = watchFolder
+            service.Timer1.Stop()
+            WaitFor(Function() Global.BatchCheck.Globals.InProgress = "0")
+        End Try
     End Sub
 
     <Fact>

@@ -43,69 +43,73 @@ Public Class BatchCheck
         WriteToLogFile("Set InProgress to 1")
         InProgress = "1"
 
-        'Get all files in folder, and delete any others that the ones we look for
-        Dim di As New IO.DirectoryInfo(watchfolder)
-        Dim aryFi As IO.FileInfo() = di.GetFiles("*.*")
-        Dim fi As IO.FileInfo
-        For Each fi In aryFi
-            If (fi.Name = "BatchList.txt") Or (fi.Name = "BatchDelete.txt") Then
-                WriteToLogFile("BatchList.txt or BatchDelete.txt is present")
-            Else
-                WriteToLogFile("The file " & fi.Name & " is incorrect, move or delete file")
-                If DeleteWatchFile = "1" Then
-                    Try
-                        WriteToLogFile("Try to delete " & fi.Name)
-                        My.Computer.FileSystem.DeleteFile(fi.FullName)
-                    Catch ex As Exception
-                        WriteToLogFile("ERROR: " & ex.Message)
-                    End Try
+        Try
+            'Get all files in folder, and delete any others that the ones we look for
+            Dim di As New IO.DirectoryInfo(watchfolder)
+            Dim aryFi As IO.FileInfo() = di.GetFiles("*.*")
+            Dim fi As IO.FileInfo
+            For Each fi In aryFi
+                If (fi.Name = "BatchList.txt") Or (fi.Name = "BatchDelete.txt") Then
+                    WriteToLogFile("BatchList.txt or BatchDelete.txt is present")
                 Else
-                    Try
-                        WriteToLogFile("Try to move " & fi.Name)
-                        My.Computer.FileSystem.MoveFile(fi.FullName, ErrorFolder & fi.Name)
-                    Catch ex As Exception
-                        WriteToLogFile("ERROR: " & ex.Message)
-                    End Try
+                    WriteToLogFile("The file " & fi.Name & " is incorrect, move or delete file")
+                    If DeleteWatchFile = "1" Then
+                        Try
+                            WriteToLogFile("Try to delete " & fi.Name)
+                            My.Computer.FileSystem.DeleteFile(fi.FullName)
+                        Catch ex As Exception
+                            WriteToLogFile("ERROR: " & ex.Message)
+                        End Try
+                    Else
+                        Try
+                            WriteToLogFile("Try to move " & fi.Name)
+                            My.Computer.FileSystem.MoveFile(fi.FullName, ErrorFolder & fi.Name)
+                        Catch ex As Exception
+                            WriteToLogFile("ERROR: " & ex.Message)
+                        End Try
+                    End If
+                    Continue For
                 End If
-                Continue For
-            End If
 
-            'Do the login
-            If My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Auto Import - Folder\Configuration", "UserprofilONOFF", Nothing) = "1" Then
-                WriteToLogFile("Userprofile is 1")
-                If m_oLogin Is Nothing Then
-                    WriteToLogFile("m_oLogin is nothing")
-                    m_oLogin = New ACDB.Login
-                    m_oLogin.Login(UserprofilUsername, UserProfilPassword)
-                    m_oLogin.ValidateUser(m_strUniqueID, True, "", "")
-                    m_oRuntimeSession = m_oLogin.RuntimeSession
+                'Do the login
+                If My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Auto Import - Folder\Configuration", "UserprofilONOFF", Nothing) = "1" Then
+                    WriteToLogFile("Userprofile is 1")
+                    If m_oRuntimeSession Is Nothing Then
+                        WriteToLogFile("m_oRuntimeSession is nothing")
+                        m_oLogin = New ACDB.Login
+                        m_oLogin.Login(UserprofilUsername, UserProfilPassword)
+                        m_oLogin.ValidateUser(m_strUniqueID, True, "", "")
+                        m_oRuntimeSession = m_oLogin.RuntimeSession
+                    End If
+                Else
+                    WriteToLogFile("Userprofile is 0")
+                    If m_oRuntimeSession Is Nothing Then
+                        WriteToLogFile("m_oRuntimeSession is nothing")
+                        m_oLogin = New ACDB.Login
+                        m_oLogin.Login("", "")
+                        m_oLogin.ValidateUser(m_strUniqueID, True, "", "")
+                        m_oRuntimeSession = m_oLogin.RuntimeSession
+                    End If
                 End If
-            Else
-                WriteToLogFile("Userprofile is 0")
-                If m_oLogin Is Nothing Then
-                    WriteToLogFile("m_oLogin is nothing")
-                    m_oLogin = New ACDB.Login
-                    m_oLogin.Login("", "")
-                    m_oLogin.ValidateUser(m_strUniqueID, True, "", "")
-                    m_oRuntimeSession = m_oLogin.RuntimeSession
+
+
+                'Process files
+                If fi.Name = "BatchList.txt" Then
+                    WriteToLogFile("BatchList.txt is found")
+                    GetBatchList()
+                    SendMail()
+                ElseIf fi.Name = "BatchDelete.txt" Then
+                    WriteToLogFile("BatchDelete.txt is found")
+                    ReadBatchList()
+                Else
+
                 End If
-            End If
 
 
-            'Process files
-            If fi.Name = "BatchList.txt" Then
-                WriteToLogFile("BatchList.txt is found")
-                GetBatchList()
-                SendMail()
-            ElseIf fi.Name = "BatchDelete.txt" Then
-                WriteToLogFile("BatchDelete.txt is found")
-                ReadBatchList()
-            Else
-
-            End If
-
-
-        Next
+            Next
+        Catch ex As Exception
+            WriteToLogFile("ERROR: " & ex.Message)
+        End Try
 
         'No more files to be found, set inprogress = "0"
         WriteToLogFile("Set inProgress to 0")
@@ -124,6 +128,7 @@ Public Class BatchCheck
                 'Ok Mail address
             Else
                 WriteToLogFile("BatchList.txt does not include a correct mailaddress")
+                My.Computer.FileSystem.DeleteFile(watchfolder & "BatchList.txt")
                 Exit Sub
             End If
         End If

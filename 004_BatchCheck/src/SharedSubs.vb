@@ -8,8 +8,9 @@ Module SharedSubs
             Try
                 My.Computer.FileSystem.WriteAllText(WorkingFolder & "\Logs\" & Now.Year & "-" & Now.Month & ".log", Now & " " & Errormess & Environment.NewLine, True)
             Catch ex As Exception
-                Dim oEventLog As New System.Diagnostics.EventLog(sLog, sMachine, sSource)
-                oEventLog.WriteEntry(ex.Message, EventLogEntryType.Error, 7016)
+                Using oEventLog As New System.Diagnostics.EventLog(sLog, sMachine, sSource)
+                    oEventLog.WriteEntry(ex.Message, EventLogEntryType.Error, 7016)
+                End Using
             End Try
         End If
     End Sub
