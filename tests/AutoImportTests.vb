@@ -64,6 +64,28 @@ Public Class AutoImportTests
     End Sub
 
     <Fact>
+    Public Sub PdfsThatGhostscriptCannotRead_AreImportedAsTheyAre()
+        Dim id As String = Guid.NewGuid().ToString("N").Substring(0, 6)
+        ' locked.pdf asks for a password to open, which Break mode does not know.
+        Dim folder As String = AddProfile("Damaged" & id, True, "1 File/Document", "locked.pdf")
+        File.WriteAllText(folder & "damaged.pdf", "not a pdf")
+        Dim recreate As String = Global.AutoImport.Globals.RecreatePDF
+        Global.AutoImport.Globals.RecreatePDF = "1"
+        Try
+            Using service As New Global.AutoImport.AutoImport()
+                service.StartImport()
+            End Using
+        Finally
+            Global.AutoImport.Globals.RecreatePDF = recreate
+        End Try
+
+        Dim imported As Func(Of String, Byte()) = Function(name) File.ReadAllBytes(Directory.GetFiles(Environment.GetEnvironmentVariable("ACDB_BATCHES"), name, SearchOption.AllDirectories).Single(Function(f) f.Contains("Damaged" & id)))
+        Assert.Equal("not a pdf", Text.Encoding.ASCII.GetString(imported("damaged.pdf")))
+        Assert.Equal(File.ReadAllBytes(DataFile("locked.pdf")), imported("locked.pdf"))
+        Assert.Empty(Directory.GetFiles(folder))
+    End Sub
+
+    <Fact>
     Public Sub SecuredAndColourPdfs_GoToTheErrorFolder_WhenSetToMove_BatchNamedAfterTheLastFolder()
         Dim id As String = Guid.NewGuid().ToString("N").Substring(0, 6)
         Dim folder As String = AddProfile("Move" & id, True, "1 File/Document", "secured.pdf", "colour.pdf", "invoice-a.pdf")

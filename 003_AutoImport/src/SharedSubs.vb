@@ -109,30 +109,32 @@ Module SharedSubs
     Function BatchNameFunction(BatchNameStatus As String, Optional FullPath As String = Nothing)
         ' An empty or Nothing FullPath falls back to the global Path.
         If FullPath = "" Then FullPath = Path
+        ' One reading of the clock, so the time and its millisecond come from the same instant.
+        Dim Stamp As DateTime = Now
         Try
             If BatchNaming = "{Batch Description}" Then
-                WriteToLogFile("Generate Batch name: " & BatchDescription & "_" & Now & ":" & Now.Millisecond)
+                WriteToLogFile("Generate Batch name: " & BatchDescription & "_" & Stamp & ":" & Stamp.Millisecond)
                 ' Names end with the current time and millisecond. Two batches made in the same
                 ' millisecond get the same name.
-                Return BatchDescription & "_" & Now & ":" & Now.Millisecond
+                Return BatchDescription & "_" & Stamp & ":" & Stamp.Millisecond
             ElseIf BatchNaming = "{Batch profilename}" Then
-                WriteToLogFile("Generate Batch name: " & ProfileName & "_" & Now & ":" & Now.Millisecond)
-                Return ProfileName & "_" & Now & ":" & Now.Millisecond
+                WriteToLogFile("Generate Batch name: " & ProfileName & "_" & Stamp & ":" & Stamp.Millisecond)
+                Return ProfileName & "_" & Stamp & ":" & Stamp.Millisecond
             ElseIf BatchNaming = "{Last folder in importpath}" Then
-                WriteToLogFile("Generate Batch name: " & LastFolderInPath(FullPath) & "_" & Now & ":" & Now.Millisecond)
-                Return LastFolderInPath(FullPath) & "_" & Now & ":" & Now.Millisecond
+                WriteToLogFile("Generate Batch name: " & LastFolderInPath(FullPath) & "_" & Stamp & ":" & Stamp.Millisecond)
+                Return LastFolderInPath(FullPath) & "_" & Stamp & ":" & Stamp.Millisecond
             ElseIf BatchNaming = "{file owner}" Then
-                WriteToLogFile("Generate Batch name: " & SharedFunctions.UsernameFromFileName(GlobalFile.Name) & "_" & Now & ":" & Now.Millisecond)
-                Return SharedFunctions.UsernameFromFileName(GlobalFile.Name) & "_" & Now & ":" & Now.Millisecond
+                WriteToLogFile("Generate Batch name: " & SharedFunctions.UsernameFromFileName(GlobalFile.Name) & "_" & Stamp & ":" & Stamp.Millisecond)
+                Return SharedFunctions.UsernameFromFileName(GlobalFile.Name) & "_" & Stamp & ":" & Stamp.Millisecond
             Else
-                WriteToLogFile("Generate Batch name: " & Now & ":" & Now.Millisecond)
-                Return Now & ":" & Now.Millisecond
+                WriteToLogFile("Generate Batch name: " & Stamp & ":" & Stamp.Millisecond)
+                Return Stamp & ":" & Stamp.Millisecond
             End If
         Catch ex As Exception
             ' The fallback name is used when a branch throws, for example when the file owner
             ' lookup fails.
-            WriteToLogFile("Exception - Generate Batch name: " & Now & ":" & Now.Millisecond)
-            Return Now & ":" & Now.Millisecond
+            WriteToLogFile("Exception - Generate Batch name: " & Stamp & ":" & Stamp.Millisecond)
+            Return Stamp & ":" & Stamp.Millisecond
         End Try
     End Function
 
@@ -174,6 +176,7 @@ Module SharedSubs
 
         Catch ex As Exception
             WriteToLogFile("ERROR: " & ex.Message)
+            If Not myConnection Is Nothing Then myConnection.Close()
         End Try
     End Sub
 
@@ -428,13 +431,20 @@ exitThis:
                     proc.WaitForExit()
                 Catch ex As InvalidOperationException
                 End Try
+                Dim ExitCode As Integer = proc.ExitCode
                 proc.Dispose()
                 proc.Close()
 
                 Try
-                    WriteToLogFile("Delete file " & Globals.Path & FileName & " new recreated PDF")
-                    ' The SEC copy is deleted whatever Ghostscript's result was.
-                    My.Computer.FileSystem.DeleteFile(Globals.Path & "SEC" & FileName)
+                    If ExitCode = 0 Then
+                        WriteToLogFile("Delete file " & Globals.Path & FileName & " new recreated PDF")
+                        ' The SEC copy is deleted once Ghostscript has recreated the file.
+                        My.Computer.FileSystem.DeleteFile(Globals.Path & "SEC" & FileName)
+                    Else
+                        ' Ghostscript failed, so the original takes its name back.
+                        WriteToLogFile("ERROR: Ghostscript could not recreate " & FileName)
+                        My.Computer.FileSystem.MoveFile(Globals.Path & "SEC" & FileName, Globals.Path & FileName, True)
+                    End If
                 Catch ex As Exception
                     WriteToLogFile("ERROR: " & ex.Message)
                 End Try
@@ -483,12 +493,19 @@ exitThis:
                         proc.WaitForExit()
                     Catch ex As InvalidOperationException
                     End Try
+                    Dim ExitCode As Integer = proc.ExitCode
                     proc.Dispose()
                     proc.Close()
 
                     Try
-                        WriteToLogFile("Delete file " & Path & "\" & FileName & " new None Secured PDF was created.")
-                        My.Computer.FileSystem.DeleteFile(Path & "\SEC" & FileName)
+                        If ExitCode = 0 Then
+                            WriteToLogFile("Delete file " & Path & "\" & FileName & " new None Secured PDF was created.")
+                            My.Computer.FileSystem.DeleteFile(Path & "\SEC" & FileName)
+                        Else
+                            ' Ghostscript failed, for example on a wrong password, so the original takes its name back.
+                            WriteToLogFile("ERROR: Ghostscript could not remove the security from " & FileName)
+                            My.Computer.FileSystem.MoveFile(Path & "\SEC" & FileName, Path & "\" & FileName, True)
+                        End If
                     Catch ex As Exception
                         WriteToLogFile("ERROR: " & ex.Message)
                     End Try
@@ -510,10 +527,9 @@ exitThis:
         Dim proc As New Process
         Try
             Threshold = System.Text.RegularExpressions.Regex.Replace(If(Threshold, ""), "[^0-9]", "")
-            ' Threshold is cut down to digits and read as a decimal fraction, so "50" gives 0.50:
-            ' lighter values turn white and darker ones black. Only two-digit values behave as a
-            ' percent: "5" gives 0.5 and "100" gives 0.100.
-            GhostScriptArguments = " -q -dBATCH -dNOPAUSE -dNOPROMPT -sDEVICE=pdfwrite -sProcessColorModel=DeviceGray -sColorConversionStrategy=Gray -dOverrideICC -r300x300 -sOutputFile=""" & Path & "\" & CSV_myGUID & FileExtension & """ -c ""<< /Install { { 0." & Threshold & " gt { 1 } { 0 } ifelse } settransfer } >> setpagedevice"" -@ """ & Path & "\" & FileName & """"
+            ' Threshold is cut down to digits and read as a percent, so "50" gives 0.5, "5" gives 0.05
+            ' and "100" gives 1: lighter values turn white and darker ones black.
+            GhostScriptArguments = " -q -dBATCH -dNOPAUSE -dNOPROMPT -sDEVICE=pdfwrite -sProcessColorModel=DeviceGray -sColorConversionStrategy=Gray -dOverrideICC -r300x300 -sOutputFile=""" & Path & "\" & CSV_myGUID & FileExtension & """ -c ""<< /Install { { " & (Val(Threshold) / 100).ToString(Globalization.CultureInfo.InvariantCulture) & " gt { 1 } { 0 } ifelse } settransfer } >> setpagedevice"" -@ """ & Path & "\" & FileName & """"
 
             proc.StartInfo.FileName = WorkingFolder & "\gswin32c.exe"
             proc.StartInfo.Arguments = GhostScriptArguments
@@ -524,8 +540,15 @@ exitThis:
                 proc.WaitForExit()
             Catch ex As InvalidOperationException
             End Try
+            Dim ExitCode As Integer = proc.ExitCode
             proc.Dispose()
             proc.Close()
+            If ExitCode <> 0 Then
+                ' Ghostscript failed, so the input takes the place of the output and is imported as it is.
+                WriteToLogFile("ERROR: Ghostscript could not convert " & FileName & " to black and white")
+                My.Computer.FileSystem.MoveFile(Path & "\" & FileName, Path & "\" & CSV_myGUID & FileExtension, True)
+                Exit Sub
+            End If
             WriteToLogFile("Try to delete file: " & Path & "\" & FileName)
             ' The output goes to CSV_myGUID plus the extension in the same folder, so deleting the
             ' input leaves only the converted file.
