@@ -64,6 +64,28 @@ Public Class eMailTests
     End Sub
 
     <Fact>
+    Public Sub Pop3_AMailWithoutSenderDomainDateOrLongExtension_IsFetched_AndTheTraceLogClosed()
+        Dim import As String = AddProfile("pop3", "POP3", Environment.GetEnvironmentVariable("POP3_PORT"), "PDF", "Attachments only")
+        Dim notes As String = Path.Combine(NewFolder("notes"), "readme.md")
+        File.WriteAllText(notes, "notes")
+        Dim mail As String = Deliver(Mailbox("pop3", "new"), "scanner", "From the scanner", "invoice-a.pdf", notes)
+        File.WriteAllLines(mail, File.ReadAllLines(mail).Where(Function(l) Not l.StartsWith("Date: ")))
+        Dim listeners As Integer = Trace.Listeners.Count
+        Global.eMailService.Globals.LoggingForemail = "1"
+        Try
+            RunDownload()
+            RunDownload()
+        Finally
+            Global.eMailService.Globals.LoggingForemail = Nothing
+        End Try
+
+        Assert.EndsWith("invoice-a.pdf", Assert.Single(Directory.GetFiles(import, "*.pdf")))
+        Assert.Single(Directory.GetFiles(Path.Combine(WorkingFolder, "unknown", "pop3"), "*readme.md"))
+        Assert.Empty(Directory.GetFiles(Mailbox("pop3", "new")).Concat(Directory.GetFiles(Mailbox("pop3", "cur"))))
+        Assert.Equal(listeners, Trace.Listeners.Count)
+    End Sub
+
+    <Fact>
     Public Sub Imap_MergesTheBodyWithTheAttachments_MovesTheUnseenMails_AndDeletesOldBackups()
         Dim import As String = AddProfile("imap", "IMAP", Environment.GetEnvironmentVariable("IMAP_PORT"), "PDF,TIF", "email and attachments in one file (email last page)", "Unseen", "Processed")
         Deliver(Mailbox("imap", "new"), "carol@example.com", "Invoice and scan", "invoice-a.pdf", "scan.tif")
@@ -87,6 +109,18 @@ Public Class eMailTests
     End Sub
 
     <Fact>
+    Public Sub Imap_ATifThatCannotBeConverted_GoesToTheErrorFolder()
+        AddProfile("imap", "IMAP", Environment.GetEnvironmentVariable("IMAP_PORT"), "PDF,TIF", "All Attachments in one file (No email)", "Unseen")
+        Dim broken As String = Path.Combine(NewFolder("broken"), "broken.tif")
+        File.WriteAllText(broken, "not a tif")
+        Deliver(Mailbox("imap", "new"), "ivy@example.com", "Broken scan", "invoice-a.pdf", broken)
+
+        RunDownload()
+
+        Assert.Equal("not a tif", File.ReadAllText(Assert.Single(Directory.GetFiles(Path.Combine(WorkingFolder, "mailerror"), "*broken.tif", SearchOption.AllDirectories))))
+    End Sub
+
+    <Fact>
     Public Sub SeparateFiles_MergeTheBodyWithEachAttachment()
         Dim import As String = AddProfile("pop3", "POP3", Environment.GetEnvironmentVariable("POP3_PORT"), "PDF", "email and attachments in separate files (email first page)")
         Deliver(Mailbox("pop3", "new"), "alice@example.com", "Two invoices", "invoice-a.pdf", "invoice-b.pdf")
@@ -102,11 +136,14 @@ Public Class eMailTests
     Public Sub EmailOnly_ImportsTheBodyAsPdf()
         Dim import As String = AddProfile("pop3", "POP3", Environment.GetEnvironmentVariable("POP3_PORT"), "email", "email only")
         Deliver(Mailbox("pop3", "new"), "erin@example.com", "Body only", "invoice-a.pdf")
+        ' The body of this one is not found under its subject, so no PDF is made of it.
+        Deliver(Mailbox("pop3", "new"), "erin@example.com", "Invoice 12/2026", "invoice-a.pdf")
 
         RunDownload()
 
         Dim body As String = Assert.Single(Directory.GetFiles(import, "*_mail.PDF"))
         Assert.Equal(1, Pages(body))
+        Assert.Contains("Subject: Invoice 12/2026", File.ReadAllText(Assert.Single(Directory.GetFiles(Path.Combine(WorkingFolder, "mailerror"), "mail.eml", SearchOption.AllDirectories))))
     End Sub
 
     <Fact>
@@ -132,6 +169,22 @@ Public Class eMailTests
             RunDownload()
         Finally
             Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Auto Import - Folder\Engine", "CheckStartOK", "1")
+        End Try
+
+        Assert.True(File.Exists(mail))
+        File.Delete(mail)
+    End Sub
+
+    <Fact>
+    Public Sub StartDownload_WhileADownloadRuns_StartsNoOther()
+        AddProfile("pop3", "POP3", Environment.GetEnvironmentVariable("POP3_PORT"), "PDF", "Attachments only")
+        Dim mail As String = Deliver(Mailbox("pop3", "new"), "hank@example.com", "During a run", "invoice-a.pdf")
+        ' The Engine's value is "1", but a download is still running.
+        Global.eMailService.Globals.CheckStartOK = "0"
+        Try
+            RunDownload()
+        Finally
+            Global.eMailService.Globals.CheckStartOK = "1"
         End Try
 
         Assert.True(File.Exists(mail))

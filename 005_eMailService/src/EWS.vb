@@ -175,7 +175,7 @@ Public Class EWS
                                 WriteToLogFile("Not a correct attachment")
                                 item.IsRead = True
                             Else
-                                If eMailattachmentFile.Contains(UCase(fileAttachment.Name.Substring(InStrRev(fileAttachment.Name, ".", -1, vbBinaryCompare), 3))) Then
+                                If eMailattachmentFile.Contains(UCase(Mid(fileAttachment.Name, InStrRev(fileAttachment.Name, ".", -1, vbBinaryCompare) + 1, 3)).PadRight(3, "?"c)) Then
                                     WriteToLogFile("Try downloading file: " & fileAttachment.Name)
 
                                     Dim path As String

@@ -155,11 +155,10 @@ Public Class Graph
             WriteToLogFile("Attachment Count = " & AttacmentFileCount)
 
             For Each reciveFile As Attachment In attachments
-                ' InStrRev gives the 1-based position of the last dot, which as a 0-based
-                ' Substring index lands just past it, so three characters of the extension are
-                ' taken and upper-cased, e.g. "scan.pdf" gives 5 and "PDF", and "page.tiff" gives
-                ' "TIF".
-                If eMailattachmentFile.Contains(UCase(reciveFile.Name.Substring(InStrRev(reciveFile.Name, "."), 3))) Then
+                ' InStrRev gives the 1-based position of the last dot, and Mid takes up to three
+                ' characters after it, upper-cased, e.g. "scan.pdf" gives "PDF" and "page.tiff" gives
+                ' "TIF". A shorter extension is padded with "?", so it matches no file type.
+                If eMailattachmentFile.Contains(UCase(Mid(reciveFile.Name, InStrRev(reciveFile.Name, ".") + 1, 3)).PadRight(3, "?"c)) Then
                     WriteToLogFile("Try downloading file: " & reciveFile.Name)
 
                     Dim SavedAttacmhentFile As String

@@ -15,6 +15,7 @@ Public Class MergePDF
         Dim reader As PdfReader
 
         Dim readers As List(Of PdfReader) = New List(Of PdfReader)
+        Dim output As FileStream = Nothing
         Try
 
             Dim f As Integer = 0
@@ -32,7 +33,8 @@ Public Class MergePDF
 
             Dim rotation As Integer
             Dim document As Document = New Document(readers(f).GetPageSizeWithRotation(1))
-            Dim pdf As PdfWriter = PdfWriter.GetInstance(document, New FileStream(outFile, FileMode.Create))
+            output = New FileStream(outFile, FileMode.Create)
+            Dim pdf As PdfWriter = PdfWriter.GetInstance(document, output)
 
 
             document.Open()
@@ -87,6 +89,8 @@ Public Class MergePDF
             For z As Integer = 0 To readers.Count() - 1
                 readers.Item(z).Close()
             Next
+            ' The unfinished output file is released before TMP is moved.
+            If Not output Is Nothing Then output.Close()
 
             'Most likely the attachment file name is too long for the merge algorithm to handle.
             'The merge does not produce a result - all processed files are saved in the TMP folder

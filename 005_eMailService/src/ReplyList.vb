@@ -45,11 +45,13 @@ Module ReplyList
             '
             If uhrow("Reply_email") = email Then
                 WriteToLogFile("Reply email = " & email)
+                cn.Close()
                 Return "True"
             End If
 
         Next
         WriteToLogFile("If no match in the ReplyList")
+        cn.Close()
         Return "False"
     End Function
 

@@ -38,8 +38,9 @@ Public Class Service1
     End Sub
     Public Sub StartDownload()
 
-        CheckStartOK = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Auto Import - Folder\Engine", "CheckStartOK", Nothing)
-        If CheckStartOK = "1" Then
+        ' CheckStartOK is "0" while a download runs; a new one starts only when the Engine's value
+        ' in the registry is "1" too.
+        If CheckStartOK = "1" And My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Auto Import - Folder\Engine", "CheckStartOK", Nothing) = "1" Then
             SharedSubs.WriteToLogFile("CheckStartOK = 1 then start download email")
             CheckStartOK = "0"
         Else
@@ -48,10 +49,10 @@ Public Class Service1
         End If
 
 
+        Dim conn As OleDbConnection = Nothing
         Try
             'Connect to db and read the email table
             SharedSubs.WriteToLogFile("Try open batch.mdb")
-            Dim conn As OleDbConnection = Nothing
             Dim da As OleDbDataAdapter = Nothing
             conn = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + WorkingFolder + "\Batch.mdb;")
             conn.Open()
@@ -119,6 +120,7 @@ nextrow:
                                                           sMachine, sSource)
             errorLog.WriteEntry(ex.Message, EventLogEntryType.Error, 8002)
             SharedSubs.WriteToLogFile("ERROR: " & ex.Message)
+            If Not conn Is Nothing Then conn.Close()
         End Try
         SharedSubs.WriteToLogFile("Set CheckStartOK to 1")
         CheckStartOK = "1"
@@ -126,6 +128,7 @@ nextrow:
     Sub POP3download()
         'Declarationa
         Dim attachments As New ArrayList
+        Dim TraceLog As MyListener = Nothing
 
 
         '----------------------
@@ -133,7 +136,8 @@ nextrow:
         '----------------------
         If LoggingForemail = "1" Then
             Log.Enabled = True
-            Trace.Listeners.Add(New MyListener(LogPath & Now.Year & "-" & Now.Month & "-" & Now.Day & "-POP3TraceLog.log"))
+            TraceLog = New MyListener(LogPath & Now.Year & "-" & Now.Month & "-" & Now.Day & "-POP3TraceLog.log")
+            Trace.Listeners.Add(TraceLog)
             Trace.AutoFlush = True
         End If
 
@@ -194,7 +198,7 @@ nextrow:
                     End If
                     SharedSubs.WriteToLogFile("Subject: " & OutgoingSMTPsubject)
                     OutgoingSMTPbody = email.GetBodyAsText
-                    OutgoingSMTPsentdate = email.Date.Value
+                    OutgoingSMTPsentdate = email.Date.GetValueOrDefault()
                     SharedSubs.WriteToLogFile("Sent: " & OutgoingSMTPsentdate)
                     AttacmentFileCount = email.Attachments.Count
 
@@ -264,7 +268,7 @@ nextrow:
                                 Catch ex As Exception
                                     SharedSubs.WriteToLogFile("ERROR: " & ex.Message)
                                 End Try
-                            ElseIf eMailattachmentFile.Contains(UCase(attachment.FileName.Substring(InStrRev(attachment.FileName, "."), 3))) Then
+                            ElseIf eMailattachmentFile.Contains(UCase(Mid(attachment.FileName, InStrRev(attachment.FileName, ".") + 1, 3)).PadRight(3, "?"c)) Then
                                 '=================================================================================================
                                 'IMPORT ATTACHMENTS
                                 '=================================================================================================
@@ -356,19 +360,23 @@ AUTOREPLY:
         '-------------------------
         SharedSubs.WriteToLogFile("Call delete old files")
         SharedSubs.DeleteOldFiles()
+        ' The trace listener of this run is closed, so the next run adds its own.
+        If Not TraceLog Is Nothing Then Trace.Listeners.Remove(TraceLog) : TraceLog.Close()
 
     End Sub
 
     Sub iMAPdownload()
         'Declarationa
         Dim attachments As New ArrayList
+        Dim TraceLog As MyListener = Nothing
 
         '----------------------
         'Logging iMAP ACTIVITY
         '----------------------
         If LoggingForemail = "1" Then
             Log.Enabled = True
-            Trace.Listeners.Add(New MyListener(LogPath & Now.Year & "-" & Now.Month & "-" & Now.Day & "-iMAPTraceLog.log"))
+            TraceLog = New MyListener(LogPath & Now.Year & "-" & Now.Month & "-" & Now.Day & "-iMAPTraceLog.log")
+            Trace.Listeners.Add(TraceLog)
             Trace.AutoFlush = True
         End If
 
@@ -456,7 +464,7 @@ AUTOREPLY:
                     End If
                     SharedSubs.WriteToLogFile("Subject: " & OutgoingSMTPsubject)
                     OutgoingSMTPbody = email.GetBodyAsText
-                    OutgoingSMTPsentdate = email.Date.Value
+                    OutgoingSMTPsentdate = email.Date.GetValueOrDefault()
                     SharedSubs.WriteToLogFile("Sent: " & OutgoingSMTPsentdate)
                     SharedSubs.WriteToLogFile("aantal attachments " & email.Attachments.Count)
                     AttacmentFileCount = email.Attachments.Count
@@ -526,7 +534,7 @@ AUTOREPLY:
                                 Catch ex As Exception
                                     SharedSubs.WriteToLogFile("ERROR: " & ex.Message)
                                 End Try
-                            ElseIf eMailattachmentFile.Contains(UCase(attachment.FileName.Substring(InStrRev(attachment.FileName, "."), 3))) Then
+                            ElseIf eMailattachmentFile.Contains(UCase(Mid(attachment.FileName, InStrRev(attachment.FileName, ".") + 1, 3)).PadRight(3, "?"c)) Then
                                 '=================================================================================================
                                 'IMPORT ATTACHMENTS
                                 '=================================================================================================
@@ -660,6 +668,8 @@ skipatt2:
         '-------------------------
         SharedSubs.WriteToLogFile("Call deleteOldFiles")
         SharedSubs.DeleteOldFiles()
+        ' The trace listener of this run is closed, so the next run adds its own.
+        If Not TraceLog Is Nothing Then Trace.Listeners.Remove(TraceLog) : TraceLog.Close()
     End Sub
 
 

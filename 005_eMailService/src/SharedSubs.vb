@@ -31,7 +31,7 @@ Module SharedSubs
             WriteToLogFile("MailIndex = 1, try create indexfile")
             Dim at_postion = InStr(OutgoingSMTPtoAddress, "@")
             Dim afteratPart As String = Mid(OutgoingSMTPtoAddress, at_postion + 1, Len(OutgoingSMTPtoAddress))
-            Dim BeforeatPart As String = Left(OutgoingSMTPtoAddress, (Len(OutgoingSMTPtoAddress) - (Len(OutgoingSMTPtoAddress) - at_postion + 1)))
+            Dim BeforeatPart As String = Left(OutgoingSMTPtoAddress, Math.Max(Len(OutgoingSMTPtoAddress) - (Len(OutgoingSMTPtoAddress) - at_postion + 1), 0))
             ' Swaps the last three characters for "txt", so "x.eml" becomes "x.txt" beside the
             ' mail file. This assumes a three-letter extension.
             FileString = Left(FileString, FileString.Length - 3) & "txt"
@@ -255,12 +255,18 @@ Module SharedSubs
             WriteToLogFile("Get HTML content from: " & htmlFile)
             WriteToLogFile("Create temp PDF: " & eMailAttachmentPath & "TMP\" & MailUID & "_BODY.pdf")
             ' The PDF is named after MailUID in TMP. The extracted folder is deleted only when
-            ' conversion succeeds. The catch does not log the exception message.
+            ' conversion succeeds; else the catch moves it, with the mail, to the error folder.
+            ' The catch does not log the exception message.
             PdfConvert.ConvertHtmlToPdf(htmlFile, eMailAttachmentPath & "TMP\" & MailUID & "_BODY.pdf")
             'Clean up the xtracted HTML files and images
             My.Computer.FileSystem.DeleteDirectory(outputfolder, FileIO.DeleteDirectoryOption.DeleteAllContents)
         Catch ex As Exception
             WriteToLogFile("ERROR: Could not create PDF from EML")
+            Try
+                My.Computer.FileSystem.MoveDirectory(outputfolder, emailErrorFolder & Path.GetFileName(outputfolder))
+            Catch ex2 As Exception
+                WriteToLogFile("ERROR: " & ex2.Message)
+            End Try
         End Try
     End Sub
 

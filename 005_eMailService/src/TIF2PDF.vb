@@ -4,7 +4,7 @@ Module TIF2PDF
 
     ''' <summary>
     ''' Returns the path of the PDF beside the TIF. The path is returned even when conversion
-    ''' failed.
+    ''' failed; the TIF is then kept.
     ''' </summary>
     Function TiffToPDF(ByVal TIFfile As String)
         Dim PDFFile As String
@@ -13,6 +13,9 @@ Module TIF2PDF
         taskFolder = Path.GetDirectoryName(TIFfile)
         PDFFile = Path.GetFileNameWithoutExtension(TIFfile)
         Dim i As Integer = 0
+        Dim pdfStream As IO.FileStream = Nothing
+        Dim tifImage As System.Drawing.Bitmap = Nothing
+        Dim Converted As Boolean = False
         Try
             'check file if it exists, if yes add number to file name
             WriteToLogFile("Before converting TIF to PDF check if file exists")
@@ -31,8 +34,9 @@ Module TIF2PDF
 
             ' A4 with zero margins so that the image can cover the whole page.
             Dim pdfDoc As New iTextSharp.text.Document(iTextSharp.text.PageSize.A4, 0.0F, 0.0F, 0.0F, 0.0F)
-            Dim pdfWrite As iTextSharp.text.pdf.PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(pdfDoc, New IO.FileStream(taskFolder + "\" + PDFFile + ".pdf", IO.FileMode.Create))
-            Dim tifImage As System.Drawing.Bitmap = New System.Drawing.Bitmap(Path.GetFullPath(TIFfile))
+            pdfStream = New IO.FileStream(taskFolder + "\" + PDFFile + ".pdf", IO.FileMode.Create)
+            Dim pdfWrite As iTextSharp.text.pdf.PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(pdfDoc, pdfStream)
+            tifImage = New System.Drawing.Bitmap(Path.GetFullPath(TIFfile))
             Dim total As Integer = tifImage.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page)
 
             pdfDoc.Open()
@@ -57,15 +61,16 @@ Module TIF2PDF
             Next
 
             pdfDoc.Close()
-            ' The Bitmap holds the file it was loaded from, so it is disposed before Finally
-            ' deletes the TIF.
-            tifImage.Dispose()
+            Converted = True
 
         Catch ex As Exception
             WriteToLogFile("ERROR: Could not create PDF from TIF")
         Finally
-            ' The TIF is deleted whether or not the PDF was written.
-            File.Delete(TIFfile)
+            ' The Bitmap holds the file it was loaded from, so it is disposed, and the PDF stream
+            ' closed, before the TIF is deleted. The TIF is deleted only when its PDF was written.
+            If Not tifImage Is Nothing Then tifImage.Dispose()
+            If Not pdfStream Is Nothing Then pdfStream.Close()
+            If Converted Then File.Delete(TIFfile)
         End Try
 
         Return taskFolder & "\" & PDFFile & ".pdf"

@@ -8,7 +8,7 @@ Module UniqueGUID
         'Extract HostAndDomain and applyfucion to the Popbox name for the indexfile
         Dim at_postion = InStr(OutgoingSMTPtoAddress, "@")
         Dim afteratPart As String = Mid(OutgoingSMTPtoAddress, at_postion + 1, Len(OutgoingSMTPtoAddress))
-        Dim BeforeatPart As String = Left(OutgoingSMTPtoAddress, (Len(OutgoingSMTPtoAddress) - (Len(OutgoingSMTPtoAddress) - at_postion + 1)))
+        Dim BeforeatPart As String = Left(OutgoingSMTPtoAddress, Math.Max(Len(OutgoingSMTPtoAddress) - (Len(OutgoingSMTPtoAddress) - at_postion + 1), 0))
         Dim UniqueIDname As String
         Try
             ' Patterns are matched as exact, case-sensitive strings.

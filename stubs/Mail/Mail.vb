@@ -109,8 +109,10 @@ Namespace Limilabs.Mail
             End Get
         End Property
 
+        ''' <summary>Nothing when the mail has no Date header.</summary>
         Public ReadOnly Property [Date] As DateTime? Implements IMail.Date
             Get
+                If Not Message.Headers.Contains(HeaderId.Date) Then Return Nothing
                 Return Message.Date.LocalDateTime
             End Get
         End Property
