@@ -28,8 +28,8 @@ Public Class eMailTests
     Public Shared Function AddProfile(ByVal name As String, ByVal type As String, ByVal port As String, ByVal fileType As String, ByVal downloadOption As String, Optional ByVal filter As String = "All", Optional ByVal moveBox As String = "", Optional ByVal sharedMailbox As String = "") As String
         Dim importFolder As String = NewFolder("import-" & name) & "/"
         Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "UPDATE eMail SET Enabled = 0")
-        Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "INSERT INTO eMail (ProfileName, Enabled, SRVtype, MailServer, Port, SSL, UserName, Password, UseSharedMailbox, SharedMailboxEmail, InboxFolder, Filter, DelMove, DeleteMoveBox, DelOldBackupFiles, DelOldBackupDays, FilePath, FileType, DownloadOption) VALUES (?, 1, ?, '127.0.0.1', ?, 0, ?, ?, 0, ?, 'INBOX', ?, ?, ?, ?, 2, ?, ?, ?)",
-                name, type, port, name, name, sharedMailbox, filter, moveBox <> "", moveBox, moveBox <> "", importFolder, fileType, downloadOption)
+        Execute(Path.Combine(WorkingFolder, "Batch.mdb"), "INSERT INTO eMail (ProfileName, Enabled, SRVtype, MailServer, Port, SSL, UserName, Password, UseSharedMailbox, SharedMailboxEmail, InboxFolder, Filter, DelMove, DeleteMoveBox, DelOldBackupFiles, DelOldBackupDays, FilePath, FileType, DownloadOption) VALUES (?, 1, ?, '127.0.0.1', ?, 0, ?, ?, 0, ?, ?, ?, ?, ?, ?, 2, ?, ?, ?)",
+                name, type, port, name, name, sharedMailbox, If(type = "Graph", "Inbox", "INBOX"), filter, moveBox <> "", moveBox, moveBox <> "", importFolder, fileType, downloadOption)
         Return importFolder
     End Function
 
@@ -269,6 +269,11 @@ Public Class GraphTests
         Dim inbox As String = Path.Combine(Servers, "mailboxes", "graph")
         eMailTests.Deliver(Path.Combine(inbox, "new"), "graph.files@example.com", "Graph invoices", "invoice-a.pdf", "invoice-b.pdf", "tool.exe")
         eMailTests.Deliver(Path.Combine(inbox, "new"), "graph.scan@example.com", "", "scan.tif")
+        ' A mail of another folder is not fetched.
+        For Each part As String In {"cur", "tmp"}
+            Directory.CreateDirectory(Path.Combine(inbox, ".Archive", part))
+        Next
+        Dim archived As String = eMailTests.Deliver(Path.Combine(inbox, ".Archive", "new"), "graph.archive@example.com", "Archived", "invoice-a.pdf")
 
         eMailTests.RunDownload()
 
@@ -278,6 +283,7 @@ Public Class GraphTests
         Assert.All(Directory.GetFiles(Path.Combine(inbox, "cur")), Sub(f) Assert.EndsWith(":2,S", f))
         Assert.Contains("<tr><td>tool.exe</td><td>Wrong filetype, file is not imported</td></tr>", Assert.Single(MailsTo("graph.files@example.com")))
         Assert.Contains("Subject: Re: Nothing", Assert.Single(MailsTo("graph.scan@example.com")))
+        Assert.True(File.Exists(archived))
     End Sub
 
     <Fact>

@@ -93,16 +93,16 @@ Public Class Graph
     End Function
 
     Public Shared Async Function DownloadGraphMailAsync() As Task
-        Dim messages As IUserMessagesCollectionPage
+        Dim messages As IMailFolderMessagesCollectionPage
 
         WriteToLogFile("Start Graph download from profile " & emailProfileName)
-        Dim FolderId = GetFolderID(InboxFolder)
+        Dim FolderId = Await GetFolderID(InboxFolder)
         Dim AttachmentPathList As New ArrayList
 
         '-----------------------------
         '- Start download eMails
         '- We now look with a pagesize of 100
-        messages = Await GraphClient.Users(SharedMailboxEmail).Messages.Request().Top(100).GetAsync()
+        messages = Await GraphClient.Users(SharedMailboxEmail).MailFolders(FolderId).Messages.Request().Top(100).GetAsync()
 
         ' Only the first page of at most 100 messages is handled in one call.
         For Each ReceivedMail As Message In messages

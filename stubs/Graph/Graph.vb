@@ -90,6 +90,12 @@ Namespace Microsoft.Graph
             End Get
         End Property
 
+        Public ReadOnly Property MailFolders(ByVal id As String) As MailFolderRequestBuilder
+            Get
+                Return New MailFolderRequestBuilder(Client, Path & "/mailFolders/" & Uri.EscapeDataString(id))
+            End Get
+        End Property
+
         Public ReadOnly Property Messages As CollectionRequest(Of Message)
             Get
                 Return New CollectionRequest(Of Message)(Client, Path & "/messages", Function(j) New Message(j))
@@ -99,6 +105,21 @@ Namespace Microsoft.Graph
         Public ReadOnly Property Messages(ByVal id As String) As MessageRequestBuilder
             Get
                 Return New MessageRequestBuilder(Client, Path & "/messages/" & Uri.EscapeDataString(id))
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>One mail folder: its messages.</summary>
+    Public Class MailFolderRequestBuilder
+        Inherits RequestBuilderBase
+
+        Friend Sub New(ByVal client As GraphServiceClient, ByVal path As String)
+            MyBase.New(client, path)
+        End Sub
+
+        Public ReadOnly Property Messages As CollectionRequest(Of Message)
+            Get
+                Return New CollectionRequest(Of Message)(Client, Path & "/messages", Function(j) New Message(j))
             End Get
         End Property
     End Class
@@ -157,11 +178,11 @@ Namespace Microsoft.Graph
 
     Public Class CollectionPage(Of T)
         Inherits List(Of T)
-        Implements IUserMessagesCollectionPage
+        Implements IMailFolderMessagesCollectionPage
     End Class
 
-    ''' <summary>The page of a user's messages.</summary>
-    Public Interface IUserMessagesCollectionPage
+    ''' <summary>The page of a mail folder's messages.</summary>
+    Public Interface IMailFolderMessagesCollectionPage
         Inherits IEnumerable
     End Interface
 

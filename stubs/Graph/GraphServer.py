@@ -4,7 +4,8 @@
 MAILBOXES/USER, where USER is the Graph user id (the profile's SharedMailboxEmail), with only the
 requests that stubs/Graph sends, below any base path:
   GET   /users/{id}/mailFolders               Inbox (the maildir's root) and one per subfolder
-  GET   /users/{id}/messages?$top=N           the mails of new and cur, at most N
+  GET   /users/{id}/messages?$top=N           the mails of all folders (new and cur), at most N
+  GET   /users/{id}/mailFolders/{fid}/messages?$top=N   the mails of one folder, at most N
   GET   /users/{id}/messages/{mid}/attachments  each attachment as a fileAttachment
   PATCH /users/{id}/messages/{mid}            {"isRead": ...} sets or clears the maildir flag S
 A request without a bearer token gets 401, an unknown user or mail 404.
@@ -23,7 +24,7 @@ from http.server import BaseHTTPRequestHandler, ThreadingHTTPServer
 from urllib.parse import parse_qs, unquote, urlsplit
 
 MAILBOXES = sys.argv[1]
-ROUTE = re.compile(r'/users/([^/]+)/(mailFolders|messages)(?:/([^/]+)(/attachments)?)?$')
+ROUTE = re.compile(r'/users/([^/]+)/(?:mailFolders/([^/]+)/)?(mailFolders|messages)(?:/([^/]+)(/attachments)?)?$')
 
 
 def flags(path):
@@ -31,12 +32,19 @@ def flags(path):
     return name.split(':2,', 1)[1] if ':2,' in name else ''
 
 
-def mails(root):
-    """The mails of a maildir's root, by id (the file name without its flags)."""
+def folders(root):
+    """The maildir's subfolders, by name (without the leading dot)."""
+    return sorted(d[1:] for d in os.listdir(root) if d.startswith('.') and os.path.isdir(os.path.join(root, d, 'cur')))
+
+
+def mails(root, folder=None):
+    """The mails of one folder (inbox: the maildir's root) or of all, by id (the file name without its flags)."""
     found = {}
-    for sub in ('new', 'cur'):
-        for name in sorted(os.listdir(os.path.join(root, sub))):
-            found[name.split(':', 1)[0]] = os.path.join(root, sub, name)
+    for box in [folder] if folder else ['inbox'] + folders(root):
+        path = root if box == 'inbox' else os.path.join(root, '.' + box)
+        for sub in ('new', 'cur'):
+            for name in sorted(os.listdir(os.path.join(path, sub))):
+                found[name.split(':', 1)[0]] = os.path.join(path, sub, name)
     return found
 
 
@@ -90,16 +98,17 @@ class Handler(BaseHTTPRequestHandler):
         route = ROUTE.search(url.path)
         if route is None:
             return self.error(404, 'BadRequest', 'Resource not found for the segment.')
-        user, kind, mid, attachments = unquote(route[1]), route[2], unquote(route[3] or ''), route[4]
+        user, folder, kind, mid, attachments = unquote(route[1]), unquote(route[2] or ''), route[3], unquote(route[4] or ''), route[5]
         root = os.path.join(MAILBOXES, user)
         if not os.path.isdir(os.path.join(root, 'cur')):
             return self.error(404, 'ErrorInvalidUser', f'The requested user {user!r} is invalid.')
-        if kind == 'mailFolders' and not mid and method == 'GET':
-            subfolders = sorted(d[1:] for d in os.listdir(root) if d.startswith('.') and os.path.isdir(os.path.join(root, d, 'cur')))
-            return self.reply(200, {'value': [{'id': 'inbox', 'displayName': 'Inbox'}] + [{'id': d, 'displayName': d} for d in subfolders]})
-        if kind != 'messages':
+        if kind == 'mailFolders' and not mid and not folder and method == 'GET':
+            return self.reply(200, {'value': [{'id': 'inbox', 'displayName': 'Inbox'}] + [{'id': d, 'displayName': d} for d in folders(root)]})
+        if kind != 'messages' or (folder and mid):
             return self.error(405, 'ErrorInvalidRequest', 'The method is not allowed here.')
-        box = mails(root)
+        if folder and folder != 'inbox' and folder not in folders(root):
+            return self.error(404, 'ErrorItemNotFound', 'The specified folder was not found in the store.')
+        box = mails(root, folder)
         if not mid and method == 'GET':
             top = int(parse_qs(url.query).get('$top', ['10'])[0])
             return self.reply(200, {'value': [message(i, p) for i, p in list(box.items())[:top]]})
@@ -117,7 +126,7 @@ class Handler(BaseHTTPRequestHandler):
             marks = set(flags(path))
             if 'isRead' in change:
                 (marks.add if change['isRead'] else marks.discard)('S')
-            target = os.path.join(root, 'cur', mid + ':2,' + ''.join(sorted(marks)))
+            target = os.path.join(os.path.dirname(os.path.dirname(path)), 'cur', mid + ':2,' + ''.join(sorted(marks)))
             os.rename(path, target)
             return self.reply(200, message(mid, target))
         return self.error(405, 'ErrorInvalidRequest', 'The method is not allowed here.')
