@@ -136,14 +136,15 @@ Public Class eMailTests
     Public Sub EmailOnly_ImportsTheBodyAsPdf()
         Dim import As String = AddProfile("pop3", "POP3", Environment.GetEnvironmentVariable("POP3_PORT"), "email", "email only")
         Deliver(Mailbox("pop3", "new"), "erin@example.com", "Body only", "invoice-a.pdf")
-        ' The body of this one is not found under its subject, so no PDF is made of it.
+        ' A subject that no file name can hold whole.
         Deliver(Mailbox("pop3", "new"), "erin@example.com", "Invoice 12/2026", "invoice-a.pdf")
 
         RunDownload()
 
-        Dim body As String = Assert.Single(Directory.GetFiles(import, "*_mail.PDF"))
-        Assert.Equal(1, Pages(body))
-        Assert.Contains("Subject: Invoice 12/2026", File.ReadAllText(Assert.Single(Directory.GetFiles(Path.Combine(WorkingFolder, "mailerror"), "mail.eml", SearchOption.AllDirectories))))
+        Dim bodies As String() = Directory.GetFiles(import, "*_mail.PDF")
+        Assert.Equal(2, bodies.Length)
+        Assert.All(bodies, Sub(body) Assert.Equal(1, Pages(body)))
+        Assert.Contains(bodies, Function(body) PageText(body, 1).Contains("Invoice 12/2026 body text"))
     End Sub
 
     <Fact>

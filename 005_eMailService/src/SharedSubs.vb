@@ -224,9 +224,10 @@ Module SharedSubs
         'Convert EML to HTML and PDF
         Try
             Dim reader As New Reader
-            ' ExtractToFolder writes the body and images into outputfolder. The HTML file is then
-            ' looked up by subject name.
-            reader.ExtractToFolder(EMLfile, outputfolder)
+            ' ExtractToFolder writes the body and images into outputfolder and returns their files,
+            ' the HTML body first. The reader names it after the subject, less the characters that a
+            ' file name cannot hold, and shortens a long one.
+            Dim ExtractedFiles As String() = reader.ExtractToFolder(EMLfile, outputfolder)
 
             ' Create the temp folder if not exist
             If Not System.IO.Directory.Exists(eMailAttachmentPath & "TMP") Then
@@ -234,18 +235,10 @@ Module SharedSubs
                 ' backslash.
                 My.Computer.FileSystem.CreateDirectory(eMailAttachmentPath & "TMP")
             End If
-            Dim MyEMLname As String
-            ' A subject equal to the literal text "Nothing" falls back to "email".
-            If OutgoingSMTPsubject = "Nothing" Then
-                MyEMLname = "email"
-            Else
-                MyEMLname = OutgoingSMTPsubject
-            End If
-
-            ' The subject can contain path parts such as "..\". GetFullPath resolves them, and the
-            ' prefix check rejects any result outside outputfolder. The trailing separator on
-            ' outputBase stops a sibling like "out2" from matching "out".
-            Dim htmlFile As String = Path.GetFullPath(outputfolder & "\" & MyEMLname & ".htm")
+            ' GetFullPath resolves any path parts of the body's name, and the prefix check rejects a
+            ' result outside outputfolder. The trailing separator on outputBase stops a sibling like
+            ' "out2" from matching "out".
+            Dim htmlFile As String = Path.GetFullPath(ExtractedFiles(0))
             Dim outputBase As String = Path.GetFullPath(outputfolder).TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
             If Not htmlFile.StartsWith(outputBase, StringComparison.OrdinalIgnoreCase) Then
                 WriteToLogFile("ERROR: Could not create PDF from EML, HTML file is outside " & outputfolder)
