@@ -4,8 +4,8 @@ Imports VB = Microsoft.VisualBasic
 
 ''' <summary>
 ''' Each converter starts its own Office instance for a single file, writes the PDF beside it and,
-''' once it is written, deletes the source. Every file name passed in must start with a one-character prefix such as
-''' "-", which the PDF name drops.
+''' once it is written, deletes the source. Every file name passed in must start with a
+''' one-character prefix such as "-", which the PDF name drops.
 ''' </summary>
 Module ConvertFunction
     Public Sub ConvertWord(ByVal WordFile As String)

@@ -225,8 +225,8 @@ Module SharedSubs
         Try
             Dim reader As New Reader
             ' ExtractToFolder writes the body and images into outputfolder and returns their files,
-            ' the HTML body first. The reader names it after the subject, less the characters that a
-            ' file name cannot hold, and shortens a long one.
+            ' the body first. The reader names the body after the subject, less the characters that
+            ' a file name cannot hold, and shortens a long one.
             Dim ExtractedFiles As String() = reader.ExtractToFolder(EMLfile, outputfolder)
 
             ' Create the temp folder if not exist
