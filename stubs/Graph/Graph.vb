@@ -96,12 +96,6 @@ Namespace Microsoft.Graph
             End Get
         End Property
 
-        Public ReadOnly Property Messages As CollectionRequest(Of Message)
-            Get
-                Return New CollectionRequest(Of Message)(Client, Path & "/messages", Function(j) New Message(j))
-            End Get
-        End Property
-
         Public ReadOnly Property Messages(ByVal id As String) As MessageRequestBuilder
             Get
                 Return New MessageRequestBuilder(Client, Path & "/messages/" & Uri.EscapeDataString(id))
