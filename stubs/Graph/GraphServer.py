@@ -4,7 +4,6 @@
 MAILBOXES/USER, where USER is the Graph user id (the profile's SharedMailboxEmail), with only the
 requests that stubs/Graph sends, below any base path:
   GET   /users/{id}/mailFolders               Inbox (the maildir's root) and one per subfolder
-  GET   /users/{id}/messages?$top=N           the mails of all folders (new and cur), at most N
   GET   /users/{id}/mailFolders/{fid}/messages?$top=N   the mails of one folder, at most N
   GET   /users/{id}/messages/{mid}/attachments  each attachment as a fileAttachment
   PATCH /users/{id}/messages/{mid}            {"isRead": ...} sets or clears the maildir flag S
