@@ -10,7 +10,7 @@ namespace ACDB
     /// </summary>
     [ComImport]
     [Guid("C49DF78B-F12D-11D3-A41D-009027253C28")]
-    [ClassInterface((short) 0)]
+    [ClassInterface(ClassInterfaceType.None)]
     public class BatchClass : _Batch, Batch
     {
 		[DispId(1610809362)]

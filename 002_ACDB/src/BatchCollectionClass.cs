@@ -8,7 +8,7 @@ namespace ACDB
     /// enumerator.
     /// </summary>
     [ComImport]
-    [ClassInterface((short)0)]
+    [ClassInterface(ClassInterfaceType.None)]
     [Guid("C49DF778-F12D-11D3-A41D-009027253C28")]
     public class BatchCollectionClass : _BatchCollection, BatchCollection, System.Collections.IEnumerable
 	{
@@ -39,7 +39,7 @@ namespace ACDB
         /// DispId -4 is the standard COM enumeration member; its result is adapted to an
         /// IEnumerator by the custom marshaler.
         /// </summary>
-        [TypeLibFunc((short) 64)]
+        [TypeLibFunc(TypeLibFuncFlags.FHidden)]
         [DispId(-4)]
         [return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType = "System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
         public virtual extern IEnumerator GetEnumerator();

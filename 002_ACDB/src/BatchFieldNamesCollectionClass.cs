@@ -6,10 +6,10 @@ namespace ACDB
     /// <summary>
     /// Wrapper for the list of batch field names, enumerable with foreach.
     /// </summary>
-    [TypeLibType((short) 2)]
+    [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [Guid("EDB4F28C-FA44-4041-977F-7BDDAC8A0FD1")]
 	[ComImport]
-    [ClassInterface((short)0)]
+    [ClassInterface(ClassInterfaceType.None)]
     public class BatchFieldNamesCollectionClass : _BatchFieldNamesCollection, BatchFieldNamesCollection, System.Collections.IEnumerable
     {
         /// <summary>
@@ -25,7 +25,7 @@ namespace ACDB
         /// The custom marshaler turns the COM enumerator into an IEnumerator.
         /// </summary>
         [DispId(-4)]
-        [TypeLibFunc((short) 64)]
+        [TypeLibFunc(TypeLibFuncFlags.FHidden)]
         [return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType = "System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
         public virtual extern IEnumerator GetEnumerator();
     }

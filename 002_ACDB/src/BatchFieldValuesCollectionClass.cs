@@ -6,8 +6,8 @@ namespace ACDB
     /// <summary>
     /// Wrapper for the values of one batch field, enumerable with foreach.
     /// </summary>
-    [TypeLibType((short) 2)]
-    [ClassInterface((short)0)]
+    [TypeLibType(TypeLibTypeFlags.FCanCreate)]
+    [ClassInterface(ClassInterfaceType.None)]
     [ComImport]
     [Guid("B10AC8D3-BD23-4E9F-A071-A66AD55EB360")]
     public class BatchFieldValuesCollectionClass : _BatchFieldValuesCollection, BatchFieldValuesCollection, System.Collections.IEnumerable
@@ -24,7 +24,7 @@ namespace ACDB
         /// </summary>
         [DispId(-4)]
         [return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType = "System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
-        [TypeLibFunc((short) 64)]
+        [TypeLibFunc(TypeLibFuncFlags.FHidden)]
         public virtual extern IEnumerator GetEnumerator();
     }
 }

@@ -7,11 +7,11 @@ namespace ACDB
 	#pragma warning disable 1591
 
 	    /// <summary>
-	    /// TypeLibType 4304 marks a dispatchable, dual, hidden interface; methods are called
+	    /// TypeLibType marks a dispatchable, dual, hidden interface; methods are called
 	    /// through the listed DispIds, so each DispId must stay as it is or the call reaches a
 	    /// different member.
 	    /// </summary>
-	    [TypeLibType(4304)]
+	    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
 	    [Guid("4EC787E4-6874-4C1A-B263-3B4C2C31A9CA")]
 	    [ComImport()]
 	    public interface _Batch
@@ -125,7 +125,7 @@ namespace ACDB
 	    /// Batches can be added, removed by index or key, refreshed and enumerated.
 	    /// </summary>
 	    [Guid("C49DF777-F12D-11D3-A41D-009027253C28")]
-	    [TypeLibType(4304)]
+	    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
 	    [ComImport()]
 	    public interface _BatchCollection : System.Collections.IEnumerable
 	    {
@@ -147,12 +147,12 @@ namespace ACDB
 	        /// </summary>
 	        [DispId(-4)]
 	        [MethodImpl(MethodImplOptions.InternalCall)]
-	        [TypeLibFunc(64)]
+	        [TypeLibFunc(TypeLibFuncFlags.FHidden)]
 	        [return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType = "System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
 				new System.Collections.IEnumerator GetEnumerator();
 	    }
 
-	    [TypeLibType(4304)]
+	    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
 	    [Guid("33FC4548-3160-49D9-A92E-9A7687B98427")]
 	    [ComImport()]
 	    public interface _BatchFieldNamesCollection : System.Collections.IEnumerable
@@ -160,13 +160,13 @@ namespace ACDB
 	        [DispId(1610809348)]
 	        void Refresh([In(), Out(), Optional(), DefaultParameterValue(true)] ref bool bUserFilter);
 	        [DispId(-4)]
-	        [TypeLibFunc(64)]
+	        [TypeLibFunc(TypeLibFuncFlags.FHidden)]
 	        [MethodImpl(MethodImplOptions.InternalCall)]
 	        [return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType = "System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
 				new System.Collections.IEnumerator GetEnumerator();
 	    }
 
-	    [TypeLibType(4304)]
+	    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
 	    [Guid("F82FCD13-2639-4489-9F14-AD2D4397EBD6")]
 	    [ComImport()]
 	    public interface _BatchFieldValuesCollection : System.Collections.IEnumerable
@@ -178,12 +178,12 @@ namespace ACDB
 	        void Refresh([In(), MarshalAs(UnmanagedType.BStr, SafeArraySubType = VarEnum.VT_EMPTY)] string strFieldName);
 	        [DispId(-4)]
 	        [MethodImpl(MethodImplOptions.InternalCall)]
-	        [TypeLibFunc(64)]
+	        [TypeLibFunc(TypeLibFuncFlags.FHidden)]
 	        [return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType = "System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
 				new System.Collections.IEnumerator GetEnumerator();
 	    }
 
-	    [TypeLibType(4304)]
+	    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
 	    [Guid("1436CAA4-EA03-4DEC-BF75-490B7271147C")]
 	    [ComImport()]
 	    public interface _Login
@@ -219,7 +219,7 @@ namespace ACDB
 	    /// Second login interface; its DispIds differ from _Login for the same member names, so the
 	    /// two cannot be swapped by casting alone.
 	    /// </summary>
-	    [TypeLibType(4304)]
+	    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
 	    [Guid("F3AF747A-F42F-44A8-B5D6-E3219D72D165")]
 	    [ComImport()]
 	    public interface _Login2
@@ -257,7 +257,7 @@ namespace ACDB
 	    [Guid("C49DF783-F12D-11D3-A41D-009027253C28")]
 	    [ComImport()]
 	    [ComConversionLoss()]
-	    [TypeLibType(4304)]
+	    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
 	    public interface _ProcessCollection : System.Collections.IEnumerable
 	    {
 	        [DispId(1610809348)]
@@ -271,7 +271,7 @@ namespace ACDB
 	        /// Same enumerator binding as the batch collection, so foreach works the same way here.
 	        /// </summary>
 	        [DispId(-4)]
-	        [TypeLibFunc(64)]
+	        [TypeLibFunc(TypeLibFuncFlags.FHidden)]
 	        [return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType = "System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
 				[MethodImpl(MethodImplOptions.InternalCall)]
 				new System.Collections.IEnumerator GetEnumerator();
@@ -279,7 +279,7 @@ namespace ACDB
 
 	    [Guid("C49DF77D-F12D-11D3-A41D-009027253C28")]
 	    [ComImport()]
-	    [TypeLibType(4304)]
+	    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
 	    public interface _PublishedBatchClass
 	    {
 	        [DispId(1745027075)]
@@ -556,7 +556,7 @@ namespace ACDB
 
     [ComImport()]
     [Guid("C49DF781-F12D-11D3-A41D-009027253C28")]
-    [ClassInterface((short)0)]
+    [ClassInterface(ClassInterfaceType.None)]
     public class LoginClass : Login
     {
         [DispId(1610809351)]
@@ -583,7 +583,7 @@ namespace ACDB
 
     [ComEventInterface(typeof(__RuntimeSession), typeof(__RuntimeSession_EventProvider))]
     [ComVisible(false)]
-    [TypeLibType((short)16)]
+    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public interface __RuntimeSession_Event
     {
         event __RuntimeSession_BatchAvailableEventHandler BatchAvailable;
@@ -591,7 +591,7 @@ namespace ACDB
 
     [ComImport()]
     [Guid("C49DF784-F12D-11D3-A41D-009027253C28")]
-    [TypeLibType(4304)]
+    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     public interface Process
     {
     }

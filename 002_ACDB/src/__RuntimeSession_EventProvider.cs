@@ -21,11 +21,9 @@ namespace ACDB
 		/// </summary>
 		private void Init()
 		{
-			IConnectionPoint pCP = null;
 			// Interface ID of the event interface whose connection point receives the sinks.
-			Guid riid = new Guid(new byte[] { 11, 177, 99, 210, 34, 209, 27, 64, 168, 107, 74, 73, 150, 216, 228, 23 });
-			m_ConnectionPointContainer.FindConnectionPoint(ref riid, out pCP);
-			m_ConnectionPoint = (IConnectionPoint)pCP;
+			Guid riid = typeof(__RuntimeSession).GUID;
+			m_ConnectionPointContainer.FindConnectionPoint(ref riid, out m_ConnectionPoint);
 			m_aEventSinkHelpers = new ArrayList();
 		}
 
@@ -43,13 +41,11 @@ namespace ACDB
 				{
 					Init();
 				}
-				__RuntimeSession_SinkHelper __RuntimeSession_SinkHelper = new __RuntimeSession_SinkHelper();
-				int cookie = 0;
-				m_ConnectionPoint.Advise(__RuntimeSession_SinkHelper, out cookie);
+				__RuntimeSession_SinkHelper sinkHelper = new __RuntimeSession_SinkHelper();
 				// The cookie is kept so that remove can unadvise exactly this sink.
-				__RuntimeSession_SinkHelper.m_dwCookie = cookie;
-				__RuntimeSession_SinkHelper.m_BatchAvailableDelegate = handler;
-				m_aEventSinkHelpers.Add(__RuntimeSession_SinkHelper);
+				m_ConnectionPoint.Advise(sinkHelper, out sinkHelper.m_dwCookie);
+				sinkHelper.m_BatchAvailableDelegate = handler;
+				m_aEventSinkHelpers.Add(sinkHelper);
 			}
 			finally
 			{
@@ -69,16 +65,16 @@ namespace ACDB
 				if (m_aEventSinkHelpers != null)
 				{
 					int count = m_aEventSinkHelpers.Count;
-					int num = 0;
+					int index = 0;
 					if (0 < count)
 					{
 						do
 						{
-							__RuntimeSession_SinkHelper __RuntimeSession_SinkHelper = (__RuntimeSession_SinkHelper)m_aEventSinkHelpers[num];
-							if (__RuntimeSession_SinkHelper.m_BatchAvailableDelegate != null && __RuntimeSession_SinkHelper.m_BatchAvailableDelegate.Equals(handler))
+							__RuntimeSession_SinkHelper sinkHelper = (__RuntimeSession_SinkHelper)m_aEventSinkHelpers[index];
+							if (sinkHelper.m_BatchAvailableDelegate != null && sinkHelper.m_BatchAvailableDelegate.Equals(handler))
 							{
-								m_aEventSinkHelpers.RemoveAt(num);
-								m_ConnectionPoint.Unadvise(__RuntimeSession_SinkHelper.m_dwCookie);
+								m_aEventSinkHelpers.RemoveAt(index);
+								m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
 								// Count was taken before the removal, so this is true when the
 								// removed sink was the last one; the connection point is released
 								// and rebuilt on the next add.
@@ -90,9 +86,9 @@ namespace ACDB
 								}
 								return;
 							}
-							num++;
+							index++;
 						}
-						while (num < count);
+						while (index < count);
 					}
 					return;
 				}

@@ -7,7 +7,7 @@ namespace ACDB
 	/// forwards to that handler.
 	/// </summary>
 	[TypeLibType(TypeLibTypeFlags.FHidden)]
-	[ClassInterface((short) 0)]
+	[ClassInterface(ClassInterfaceType.None)]
 	public sealed class __RuntimeSession_SinkHelper : __RuntimeSession
 	{
 		public __RuntimeSession_BatchAvailableEventHandler m_BatchAvailableDelegate;
