@@ -117,8 +117,8 @@ Public Class EWS
                 OutgoingSMTPbody = inboxItem.Body
 
                 'Count attachments in Email
-                AttacmentFileCount = email.Attachments.Count
-                WriteToLogFile("Attachment Count = " & AttacmentFileCount)
+                AttachmentFileCount = email.Attachments.Count
+                WriteToLogFile("Attachment Count = " & AttachmentFileCount)
                 'List for reply message 
                 Dim replyAttachmentFiles As New AttachmentFiles
                 replyAttachmentFiles.FileNameHeader = "File Names"
@@ -163,10 +163,10 @@ Public Class EWS
                     MoveMerge("email only", Nothing)
                     SuccessMail = "1"
                 Else
-                    If AttacmentFileCount = 0 Then
+                    If AttachmentFileCount = 0 Then
                         WriteToLogFile("Attachment Count is zero goto next mail")
                     Else
-                        WriteToLogFile("Attachment count is " & AttacmentFileCount & " continue get all files")
+                        WriteToLogFile("Attachment count is " & AttachmentFileCount & " continue get all files")
                         Dim item = EmailMessage.Bind(service, inboxItem.Id, _
                         New PropertySet(ItemSchema.Attachments))
                         For Each attachment As Attachment In item.Attachments
@@ -252,7 +252,7 @@ Public Class EWS
                 If EnableAutoReply = "1" Then
                     WriteToLogFile("Send an autoreply")
                     'if count > 1 then autoreply template with attachment, else autoreply with text only
-                    If AttacmentFileCount > 1 Then
+                    If AttachmentFileCount > 1 Then
                         SendAutoReplyTemplate(replyAttachmentFiles)
                     Else
                         SendAutoReply()

@@ -78,7 +78,7 @@ Module Globals
     ''' This starts at 0 and is never reset here. Any per-mailbox count has to be cleared by the
     ''' caller.
     ''' </summary>
-    Public AttacmentFileCount As Integer = 0
+    Public AttachmentFileCount As Integer = 0
     ''' <summary>
     ''' These are fixed status texts, not registry settings.
     ''' </summary>

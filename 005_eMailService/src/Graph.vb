@@ -33,7 +33,7 @@ Public Class Graph
         Try
 
             Dim tmpAccessToken As String
-            tmpAccessToken = Await AccurieToken()
+            tmpAccessToken = Await AcquireToken()
 
 
             Dim authenticationProvider = New DelegateAuthenticationProvider(Async Function(requestMessage)
@@ -53,7 +53,7 @@ Public Class Graph
     ''' eMailServer fills GraphAuthorityFormat. On failure the error is logged and Nothing is
     ''' returned.
     ''' </summary>
-    Public Shared Async Function AccurieToken() As Task(Of String)
+    Public Shared Async Function AcquireToken() As Task(Of String)
         Dim accessToken As String
 
         WriteToLogFile("Accurie Graph Token")
@@ -121,11 +121,11 @@ Public Class Graph
             WriteToLogFile("Sent: " & ReceivedMail.SentDateTime.ToString)
             OutgoingSMTPsentdate = ReceivedMail.SentDateTime.ToString
 
-            Dim MailtoAdress As Recipient
+            Dim ToRecipient As Recipient
             ' MailtoAddress ends up holding the last To recipient.
-            For Each MailtoAdress In ReceivedMail.ToRecipients
-                WriteToLogFile("To: " & MailtoAdress.EmailAddress.Address.ToString)
-                MailtoAddress = MailtoAdress.EmailAddress.Address
+            For Each ToRecipient In ReceivedMail.ToRecipients
+                WriteToLogFile("To: " & ToRecipient.EmailAddress.Address.ToString)
+                MailtoAddress = ToRecipient.EmailAddress.Address
             Next
 
 
@@ -151,56 +151,56 @@ Public Class Graph
 
             Dim attachments = Await GraphClient.Users(SharedMailboxEmail).Messages(ReceivedMail.Id).Attachments.Request().GetAsync()
             ' The listed messages carry no attachments, so they are counted as fetched.
-            AttacmentFileCount = attachments.Count
-            WriteToLogFile("Attachment Count = " & AttacmentFileCount)
+            AttachmentFileCount = attachments.Count
+            WriteToLogFile("Attachment Count = " & AttachmentFileCount)
 
-            For Each reciveFile As Attachment In attachments
+            For Each receivedFile As Attachment In attachments
                 ' InStrRev gives the 1-based position of the last dot, and Mid takes up to three
                 ' characters after it, upper-cased, e.g. "scan.pdf" gives "PDF" and "page.tiff" gives
                 ' "TIF". A shorter extension is padded with "?", so it matches no file type.
-                If eMailattachmentFile.Contains(UCase(Mid(reciveFile.Name, InStrRev(reciveFile.Name, ".") + 1, 3)).PadRight(3, "?"c)) Then
-                    WriteToLogFile("Try downloading file: " & reciveFile.Name)
+                If eMailattachmentFile.Contains(UCase(Mid(receivedFile.Name, InStrRev(receivedFile.Name, ".") + 1, 3)).PadRight(3, "?"c)) Then
+                    WriteToLogFile("Try downloading file: " & receivedFile.Name)
 
-                    Dim SavedAttacmhentFile As String
+                    Dim SavedAttachmentFile As String
                     ' "Attachments only" writes straight into the attachment folder; every other
                     ' option stages files in TMP and lists them for the merge.
                     If DownloadOption = "Attachments only" Then
-                        SavedAttacmhentFile = eMailAttachmentPath & myGUID() & RemoveUnwantedChar(reciveFile.Name)
+                        SavedAttachmentFile = eMailAttachmentPath & myGUID() & RemoveUnwantedChar(receivedFile.Name)
                     Else
-                        SavedAttacmhentFile = eMailAttachmentPath & "TMP\" & myGUID() & RemoveUnwantedChar(reciveFile.Name)
+                        SavedAttachmentFile = eMailAttachmentPath & "TMP\" & myGUID() & RemoveUnwantedChar(receivedFile.Name)
                         My.Computer.FileSystem.CreateDirectory(eMailAttachmentPath & "TMP")
                     End If
 
                     ' Set once any allowed attachment is saved, and reset to "0" after each mail.
                     SuccessMail = "1"
-                    WriteToLogFile("Save correct attachment file to " & SavedAttacmhentFile)
-                    System.IO.File.WriteAllBytes(SavedAttacmhentFile, DirectCast(reciveFile, FileAttachment).ContentBytes)
+                    WriteToLogFile("Save correct attachment file to " & SavedAttachmentFile)
+                    System.IO.File.WriteAllBytes(SavedAttachmentFile, DirectCast(receivedFile, FileAttachment).ContentBytes)
                     If DownloadOption <> "Attachments only" Then
                         '- Convert TIF to PDF is needed
-                        If UCase(SavedAttacmhentFile).Contains(".TIF") Then
+                        If UCase(SavedAttachmentFile).Contains(".TIF") Then
                             WriteToLogFile("Try to convert TIF to PDF")
-                            SavedAttacmhentFile = TIF2PDF.TiffToPDF(SavedAttacmhentFile)
+                            SavedAttachmentFile = TIF2PDF.TiffToPDF(SavedAttachmentFile)
                         End If
 
-                        AttachmentPathList.Add(SavedAttacmhentFile)
+                        AttachmentPathList.Add(SavedAttachmentFile)
                     End If
 
                     ' One index file is written per saved attachment.
-                    CreateMailIndexFile(SavedAttacmhentFile)
+                    CreateMailIndexFile(SavedAttachmentFile)
                     WriteToLogFile("Add files to list of OK attachments")
-                    AttachmentsLists.Items.Add(New AttachmentItem(reciveFile.Name, AttachmentFileStatusOK))
+                    AttachmentsLists.Items.Add(New AttachmentItem(receivedFile.Name, AttachmentFileStatusOK))
                 Else
                     ' Disallowed types are still listed as NG for the auto-reply, whether or not
                     ' they are kept on disk.
                     If SaveUnknownAttachment = "1" Then
-                        WriteToLogFile("Save wrong filetype to " & SaveUnknownAttachmentPath & emailProfileName & "\" & myGUID() & RemoveUnwantedChar(reciveFile.Name))
+                        WriteToLogFile("Save wrong filetype to " & SaveUnknownAttachmentPath & emailProfileName & "\" & myGUID() & RemoveUnwantedChar(receivedFile.Name))
                         My.Computer.FileSystem.CreateDirectory(SaveUnknownAttachmentPath & emailProfileName)
                         '- Save unknow attachment file
-                        System.IO.File.WriteAllBytes(SaveUnknownAttachmentPath & emailProfileName & "\" & myGUID() & RemoveUnwantedChar(reciveFile.Name), DirectCast(reciveFile, FileAttachment).ContentBytes)
+                        System.IO.File.WriteAllBytes(SaveUnknownAttachmentPath & emailProfileName & "\" & myGUID() & RemoveUnwantedChar(receivedFile.Name), DirectCast(receivedFile, FileAttachment).ContentBytes)
                     End If
 
-                    WriteToLogFile("Try add " & reciveFile.Name & " to NG attachments")
-                    AttachmentsLists.Items.Add(New AttachmentItem(reciveFile.Name, AttachmentFileStatusNG))
+                    WriteToLogFile("Try add " & receivedFile.Name & " to NG attachments")
+                    AttachmentsLists.Items.Add(New AttachmentItem(receivedFile.Name, AttachmentFileStatusNG))
                 End If
             Next
 
@@ -248,7 +248,7 @@ Public Class Graph
                 WriteToLogFile("Send an autoreply")
                 ' With more than one attachment the reply lists each file and its status;
                 ' otherwise a plain reply is sent.
-                If AttacmentFileCount > 1 Then
+                If AttachmentFileCount > 1 Then
                     SendAutoReplyTemplate(AttachmentsLists)
                 Else
                     SendAutoReply()

@@ -33,17 +33,17 @@ Module ReplyList
         WriteToLogFile("fill Dataset")
         DAReplyList.Fill(ds)
 
-        Dim uhrow As DataRow
+        Dim row As DataRow
         Dim t As DataTable
         t = ds.Tables(0)
 
         WriteToLogFile("Start getting index rows")
         ' With no matching rows the loop is skipped and the result is "False".
-        For Each uhrow In t.Rows
+        For Each row In t.Rows
             '
             ' Each datarow is a separte person record.
             '
-            If uhrow("Reply_email") = email Then
+            If row("Reply_email") = email Then
                 WriteToLogFile("Reply email = " & email)
                 cn.Close()
                 Return "True"

@@ -200,14 +200,14 @@ nextrow:
                     OutgoingSMTPbody = email.GetBodyAsText
                     OutgoingSMTPsentdate = email.Date.GetValueOrDefault()
                     SharedSubs.WriteToLogFile("Sent: " & OutgoingSMTPsentdate)
-                    AttacmentFileCount = email.Attachments.Count
+                    AttachmentFileCount = email.Attachments.Count
 
                     '---------------------------------------------
                     'Add items in listview for counting attachments
                     '---------------------------------------------
-                    Dim FileatachmentListView As New AttachmentFiles
-                    FileatachmentListView.FileNameHeader = "File Names"
-                    FileatachmentListView.FileStatusHeader = "Status"
+                    Dim replyAttachmentFiles As New AttachmentFiles
+                    replyAttachmentFiles.FileNameHeader = "File Names"
+                    replyAttachmentFiles.FileStatusHeader = "Status"
 
                     ''''''''''''''''''''''''''
                     'DOWNLOAD COMPLETE MAIL
@@ -290,7 +290,7 @@ nextrow:
                                 'Create index file for web-enable 
                                 SharedSubs.CreateMailIndexFile(attachmentPath)
                                 'attachment downloaded so add status
-                                FileatachmentListView.Items.Add(New AttachmentItem(attachment.FileName, AttachmentFileStatusOK))
+                                replyAttachmentFiles.Items.Add(New AttachmentItem(attachment.FileName, AttachmentFileStatusOK))
                             Else
                                 '=================================================================================================
                                 'WRONG FILETYPE DETECTED
@@ -302,7 +302,7 @@ nextrow:
                                     SharedSubs.WriteToLogFile("Save unknown attachment to disk")
                                 End If
                                 'attachment is wrong file type but needs to be send in autoreply.
-                                FileatachmentListView.Items.Add(New AttachmentItem(attachment.FileName, AttachmentFileStatusNG))
+                                replyAttachmentFiles.Items.Add(New AttachmentItem(attachment.FileName, AttachmentFileStatusNG))
                             End If
                             SharedSubs.WriteToLogFile("Get next attachment")
                         Next
@@ -331,8 +331,8 @@ AUTOREPLY:
                     'Send auto reply 
                     If EnableAutoReply = "1" Then
                         SharedSubs.WriteToLogFile("Send an autoreply")
-                        If AttacmentFileCount > 1 Then
-                            SharedSubs.SendAutoReplyTemplate(FileatachmentListView)
+                        If AttachmentFileCount > 1 Then
+                            SharedSubs.SendAutoReplyTemplate(replyAttachmentFiles)
                         Else
                             SharedSubs.SendAutoReply()
                         End If
@@ -467,14 +467,14 @@ AUTOREPLY:
                     OutgoingSMTPsentdate = email.Date.GetValueOrDefault()
                     SharedSubs.WriteToLogFile("Sent: " & OutgoingSMTPsentdate)
                     SharedSubs.WriteToLogFile("aantal attachments " & email.Attachments.Count)
-                    AttacmentFileCount = email.Attachments.Count
-                    SharedSubs.WriteToLogFile("Attachment Count = " & AttacmentFileCount)
+                    AttachmentFileCount = email.Attachments.Count
+                    SharedSubs.WriteToLogFile("Attachment Count = " & AttachmentFileCount)
                     '---------------------------------------------
                     'Add items in listview for counting attachments
                     '---------------------------------------------
-                    Dim FileatachmentListView As New AttachmentFiles
-                    FileatachmentListView.FileNameHeader = "File Names"
-                    FileatachmentListView.FileStatusHeader = "Status"
+                    Dim replyAttachmentFiles As New AttachmentFiles
+                    replyAttachmentFiles.FileNameHeader = "File Names"
+                    replyAttachmentFiles.FileStatusHeader = "Status"
 
                     ''''''''''''''''''''''''''
                     'BACK UP COMPLETE MAIL
@@ -564,7 +564,7 @@ AUTOREPLY:
                                 'Create index file for web-enable 
                                 SharedSubs.CreateMailIndexFile(attachmentPath)
                                 'attachment downloaded so add status
-                                FileatachmentListView.Items.Add(New AttachmentItem(attachment.FileName, AttachmentFileStatusOK))
+                                replyAttachmentFiles.Items.Add(New AttachmentItem(attachment.FileName, AttachmentFileStatusOK))
                             Else
                                 '=================================================================================================
                                 'WRONG FILETYPE DETECTED
@@ -576,7 +576,7 @@ AUTOREPLY:
                                     attachment.Save(SaveUnknownAttachmentPath & emailProfileName & "\" & UniqueGUID.myGUID() & attachment.SafeFileName)
                                 End If
                                 'attachment is wrong file type but needs to be send in autoreply.
-                                FileatachmentListView.Items.Add(New AttachmentItem(attachment.FileName, AttachmentFileStatusNG))
+                                replyAttachmentFiles.Items.Add(New AttachmentItem(attachment.FileName, AttachmentFileStatusNG))
                             End If
                             SharedSubs.WriteToLogFile("Get next attachment")
                         Next
@@ -613,9 +613,9 @@ skipatt2:
                     'Send auto reply 
                     If EnableAutoReply = "1" Then
                         SharedSubs.WriteToLogFile("Send an autoreply")
-                        If AttacmentFileCount > 1 Then
-                            SharedSubs.SendAutoReplyTemplate(FileatachmentListView)
-                        Else 'AttacmentFileCount holds the counter value, not the collection.
+                        If AttachmentFileCount > 1 Then
+                            SharedSubs.SendAutoReplyTemplate(replyAttachmentFiles)
+                        Else 'AttachmentFileCount holds the counter value, not the collection.
                             SharedSubs.SendAutoReply()
                         End If
                     Else
@@ -623,7 +623,7 @@ skipatt2:
                     End If
 
                     SuccessMail = "0"
-                    AttacmentFileCount = 0
+                    AttachmentFileCount = 0
                     SharedSubs.WriteToLogFile("Reset successmail value and goto next file")
                 Next uid
 
@@ -654,7 +654,7 @@ skipatt2:
 
                 imapClient.Close()
                 SuccessMail = "0"
-                AttacmentFileCount = 0
+                AttachmentFileCount = 0
             End Using
         Catch ex As Exception
             Dim errorLog As EventLog = New EventLog(sLog, _

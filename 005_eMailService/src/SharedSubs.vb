@@ -29,9 +29,9 @@ Module SharedSubs
         'Create an indexfile for each outgoing email file
         If MailIndex = "1" Then
             WriteToLogFile("MailIndex = 1, try create indexfile")
-            Dim at_postion = InStr(OutgoingSMTPtoAddress, "@")
-            Dim afteratPart As String = Mid(OutgoingSMTPtoAddress, at_postion + 1, Len(OutgoingSMTPtoAddress))
-            Dim BeforeatPart As String = Left(OutgoingSMTPtoAddress, Math.Max(Len(OutgoingSMTPtoAddress) - (Len(OutgoingSMTPtoAddress) - at_postion + 1), 0))
+            Dim at_position = InStr(OutgoingSMTPtoAddress, "@")
+            Dim afteratPart As String = Mid(OutgoingSMTPtoAddress, at_position + 1, Len(OutgoingSMTPtoAddress))
+            Dim BeforeatPart As String = Left(OutgoingSMTPtoAddress, Math.Max(Len(OutgoingSMTPtoAddress) - (Len(OutgoingSMTPtoAddress) - at_position + 1), 0))
             ' Swaps the last three characters for "txt", so "x.eml" becomes "x.txt" beside the
             ' mail file. This assumes a three-letter extension.
             FileString = Left(FileString, FileString.Length - 3) & "txt"

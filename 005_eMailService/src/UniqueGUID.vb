@@ -6,9 +6,9 @@ Module UniqueGUID
     ''' </summary>
     Public Function myGUID() As String
         'Extract HostAndDomain and applyfucion to the Popbox name for the indexfile
-        Dim at_postion = InStr(OutgoingSMTPtoAddress, "@")
-        Dim afteratPart As String = Mid(OutgoingSMTPtoAddress, at_postion + 1, Len(OutgoingSMTPtoAddress))
-        Dim BeforeatPart As String = Left(OutgoingSMTPtoAddress, Math.Max(Len(OutgoingSMTPtoAddress) - (Len(OutgoingSMTPtoAddress) - at_postion + 1), 0))
+        Dim at_position = InStr(OutgoingSMTPtoAddress, "@")
+        Dim afteratPart As String = Mid(OutgoingSMTPtoAddress, at_position + 1, Len(OutgoingSMTPtoAddress))
+        Dim BeforeatPart As String = Left(OutgoingSMTPtoAddress, Math.Max(Len(OutgoingSMTPtoAddress) - (Len(OutgoingSMTPtoAddress) - at_position + 1), 0))
         Dim UniqueIDname As String
         Try
             ' Patterns are matched as exact, case-sensitive strings.

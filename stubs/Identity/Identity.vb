@@ -1,6 +1,6 @@
 ' Stand-in for the sign-in library Microsoft.Identity.Client (MSAL). The real one checks the
 ' authority through Microsoft's instance-discovery host and refuses an http authority, so no token
-' can be had on this machine; a sign-in service is not rebuilt here. Only what Graph.AccurieToken
+' can be had on this machine; a sign-in service is not rebuilt here. Only what Graph.AcquireToken
 ' calls: the client-credentials flow hands out, without any network, a token made from the client
 ' id and the scopes, which the Graph server stand-in (stubs/Graph) takes as a bearer token.
 Imports System.Collections.Generic
