@@ -10,43 +10,42 @@ Imports System.Text.RegularExpressions
 
 Public Class EWS
     Public Shared Sub Download()
-        Dim exchangeversion As Integer
+        Dim exchangeversion As ExchangeVersion
         WriteToLogFile("Start EWS download from profile " & emailProfileName)
 
         If EWSversion = "Exchange 2007 SP1" Then
-            exchangeversion = 0
+            exchangeversion = ExchangeVersion.Exchange2007_SP1
             WriteToLogFile("Exchange version = Exchange 2007 SP1")
         ElseIf EWSversion = "Exchange 2010" Then
-            exchangeversion = 1
+            exchangeversion = ExchangeVersion.Exchange2010
             WriteToLogFile("Exchange version = Exchange 2010")
         ElseIf EWSversion = "Exchange 2010 SP1" Then
-            exchangeversion = 2
+            exchangeversion = ExchangeVersion.Exchange2010_SP1
             WriteToLogFile("Exchange version = Exchange 2010 SP1")
         ElseIf EWSversion = "Exchange 2010 SP2" Then
-            exchangeversion = 3
+            exchangeversion = ExchangeVersion.Exchange2010_SP2
             WriteToLogFile("Exchange version = Exchange 2010 SP2")
         ElseIf EWSversion = "Exchange 2013" Then
-            exchangeversion = 4
+            exchangeversion = ExchangeVersion.Exchange2013
             WriteToLogFile("Exchange version = Exchange 2013")
         ElseIf EWSversion = "Exchange 2013 SP1" Then
-            exchangeversion = 5
+            exchangeversion = ExchangeVersion.Exchange2013_SP1
             WriteToLogFile("Exchange version = Exchange 2013 SP1")
         Else
             'Fallback => use the latest EWS version
-            exchangeversion = 5
+            exchangeversion = ExchangeVersion.Exchange2013_SP1
             WriteToLogFile("Exchange version = Exchange 2013 SP1")
         End If
         If BypassSLL = "1" Then
             WriteToLogFile("Bypass SLL Certificate")
             'Bypass SLL Certificate
-            Dim temp As RemoteCertificateValidationCallback = Function(se As Object, cert As X509Certificate, chain As X509Chain, sslerror As SslPolicyErrors)
-                                                                  Return True
-                                                              End Function
-            ServicePointManager.ServerCertificateValidationCallback = temp
+            ServicePointManager.ServerCertificateValidationCallback = Function(se As Object, cert As X509Certificate, chain As X509Chain, sslerror As SslPolicyErrors)
+                                                                          Return True
+                                                                      End Function
         End If
         Dim savedFileNames As New ArrayList
         Try
-            Dim service As New ExchangeService(CType(exchangeversion, ExchangeVersion))
+            Dim service As New ExchangeService(exchangeversion)
             service.Credentials = (New WebCredentials(eMailUsername, eMailPassword))
             WriteToLogFile("Username = " & eMailUsername)
             WriteToLogFile("Set server address: " & eMailServer)
