@@ -218,17 +218,17 @@ Public Class BatchCheck
 
     Private Function get_StateString(ByVal lState As Integer) As String
         Select Case lState
-            Case 2
+            Case ACDB.DorvolinDbState.DorvolinDbBatchReady
                 Return ("Ready")
-            Case 4
+            Case ACDB.DorvolinDbState.DorvolinDbBatchInProgress
                 Return ("In Progress")
-            Case 8
+            Case ACDB.DorvolinDbState.DorvolinDbBatchSuspended
                 Return ("Suspended")
-            Case 32
+            Case ACDB.DorvolinDbState.DorvolinDbBatchError
                 Return ("Error")
-            Case 64
+            Case ACDB.DorvolinDbState.DorvolinDbBatchCompleted
                 Return ("Completed")
-            Case 128
+            Case ACDB.DorvolinDbState.DorvolinDbBatchReserved
                 Return ("Reserved")
         End Select
         Debug.Assert(False, "")
@@ -248,7 +248,7 @@ Public Class BatchCheck
             With builder.AddAttachment(WorkingFolder & "\TMP\BatchList.txt")
                 .ContentType = Limilabs.Mail.Headers.ContentType.TextPlain
             End With
-            Dim outlookMessage As Limilabs.Mail.IMail = builder.Create()
+            Dim mail As Limilabs.Mail.IMail = builder.Create()
 
             Using smtp As New Limilabs.Client.SMTP.Smtp
                 If OutgoingSMTPencryption = "None" Then
@@ -262,7 +262,7 @@ Public Class BatchCheck
                     End If
                     smtp.UseBestLogin(OutgoingSMTPusername, Encode_Decode.base64Decode(regEmailPasswordGet))
                 End If
-                smtp.SendMessage(outlookMessage)
+                smtp.SendMessage(mail)
                 smtp.Close()
             End Using
         Catch ex As Exception
