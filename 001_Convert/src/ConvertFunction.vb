@@ -40,7 +40,7 @@ Module ConvertFunction
         strFileWordPDF = VB.Left(My.Computer.FileSystem.GetParentPath(WordFile) & "\" & Mid(My.Computer.FileSystem.GetName(WordFile), 2), InStrRev(WordFile, ".") - 1) & "pdf"
         ExportFormat = Word.WdExportFormat.wdExportFormatPDF
         OpenAfterExport = False
-        OptimizeFor = OptimizeFor.wdExportOptimizeForPrint
+        OptimizeFor = Word.WdExportOptimizeFor.wdExportOptimizeForPrint
         Range = Word.WdExportRange.wdExportAllDocument
         ' From and To are ignored because the range is the whole document.
         From = 0
@@ -115,7 +115,6 @@ Module ConvertFunction
         Dim bOpenAfterPublish As Boolean
         Dim bIncludeDocProps As Boolean
         Dim bIgnorePrintAreas As Boolean
-        Dim misValue As Object
         Dim Exported As Boolean = False
         objApp = New Excel.ApplicationClass()
         objWorkbook = Nothing
@@ -129,8 +128,6 @@ Module ConvertFunction
         bIncludeDocProps = True
         ' True exports whole sheets and ignores any print areas defined in the workbook.
         bIgnorePrintAreas = True
-        misValue = System.Type.Missing
-        Dim misValue1 = System.Type.Missing
 
         Try
             ' Open the Excel document.
@@ -138,9 +135,8 @@ Module ConvertFunction
                     System.Type.Missing, System.Type.Missing, System.Type.Missing, System.Type.Missing)
 
             If Not (objWorkbook Is Nothing) Then
-                ' misValue and misValue1 are passed as From and To, leaving the page range
-                ' unbounded.
-                objWorkbook.ExportAsFixedFormat(format, strFileExcelPDF, quality, bIncludeDocProps, bIgnorePrintAreas, misValue, misValue1, bOpenAfterPublish, System.Type.Missing)
+                ' System.Type.Missing as From and To leaves the page range unbounded.
+                objWorkbook.ExportAsFixedFormat(format, strFileExcelPDF, quality, bIncludeDocProps, bIgnorePrintAreas, System.Type.Missing, System.Type.Missing, bOpenAfterPublish, System.Type.Missing)
                 Exported = True
             End If
         Catch ex As Exception
