@@ -355,7 +355,7 @@ namespace ACDB
         [System.Runtime.InteropServices.DispIdAttribute(1745027074)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [return: System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.Interface)]
-        BatchCollection get_BatchCollection([System.Runtime.InteropServices.InAttribute()] DorvolinDbFilter eFilterOptions = ((DorvolinDbFilter)(0)), [System.Runtime.InteropServices.InAttribute()] int lProcessID = 0, [System.Runtime.InteropServices.InAttribute()] DorvolinDbState eStates = ((DorvolinDbState)(0)), [System.Runtime.InteropServices.InAttribute()] bool bUserFilter = true);
+        BatchCollection get_BatchCollection([System.Runtime.InteropServices.InAttribute()] DorvolinDbFilter eFilterOptions = DorvolinDbFilter.DorvolinDbNoFilter, [System.Runtime.InteropServices.InAttribute()] int lProcessID = 0, [System.Runtime.InteropServices.InAttribute()] DorvolinDbState eStates = DorvolinDbState.DorvolinDbNoStateFilter, [System.Runtime.InteropServices.InAttribute()] bool bUserFilter = true);
         
         /// <summary>
         /// Creates a batch of the named class for the given process; BatchCreate2 does the same and
