@@ -72,13 +72,17 @@ Public Module TestEnvironment
         End Using
     End Function
 
-    ''' <summary>Waits up to a minute for a condition, checking every half second.</summary>
+    ''' <summary>
+    ''' Waits up to a minute for a condition, checking every half second; true as soon as it held
+    ''' once, not read again (Mono reads a registry key that another thread saves meanwhile as empty).
+    ''' </summary>
     Public Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
         Dim deadline As DateTime = Now.AddMinutes(1)
-        Do Until condition() OrElse Now > deadline
+        Do Until condition()
+            If Now > deadline Then Return False
             Threading.Thread.Sleep(500)
         Loop
-        Return condition()
+        Return True
     End Function
 
     Public Function DataFile(ByVal name As String) As String
