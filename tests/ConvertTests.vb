@@ -84,6 +84,8 @@ Public Class ConvertTests
         Registry.SetValue(ConfigKey, "ConvertReady", "1")
         Try
             Using service As New StartableConvert()
+                ' The timer ticks every 100 ms until OnStart; no tick may start a run before it.
+                service.Timer1.Interval = 60000
                 service.Start()
 
                 Assert.False(service.Timer1.Enabled)
